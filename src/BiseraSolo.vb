@@ -218,10 +218,10 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     ''' </summary>
     Private Sub Class_Initialize_Renamed()
 
-        ' InicijalizacijaBiseraSolo must run first, since the Procitaj calls read from the paths
-        ' it sets.
-        InicijalizacijaBiseraSolo("BiseraSolo")
+        ' Komponente runs first, so a missing-file code from InicijalizacijaBiseraSolo replaces
+        ' its 20; the Procitaj calls read from the paths InicijalizacijaBiseraSolo sets.
         Komponente()
+        InicijalizacijaBiseraSolo("BiseraSolo")
         Select Case gintError
             Case 0, 20
                 ProcitajJezik()

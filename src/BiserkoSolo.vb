@@ -300,9 +300,9 @@ Imports Microsoft.VisualBasic.Compatibility
     ''' Language files load only when gintError is 0 or 20. Any other code leaves all tables empty.
     ''' </summary>
     Private Sub Class_Initialize_Renamed()
-        InicijalizacijaBiserkoSolo("BiserkoSolo")
-
         Komponente()
+
+        InicijalizacijaBiserkoSolo("BiserkoSolo")
 
         ' Дозвољени кодови грешке
         Select Case gintError

@@ -98,6 +98,31 @@ Module basBiseraNovo
 
     End Function
 
+    ''' <summary>
+    ''' Serbian Latin to Cyrillic: lj, nj and dž go first, then the single letters; case is kept.
+    ''' </summary>
+    Public Function LatinicaUCirilicu(ByRef strTekst As String) As String
+        Dim arstrDvoslovi() As String = Split("lj|nj|dž|Lj|Nj|Dž|LJ|NJ|DŽ", "|")
+        Dim strDvosloviCirilica As String = "љњџЉЊЏЉЊЏ"
+        Dim strLatinica As String = "abcčćdđefghijklmnoprsštuvzžABCČĆDĐEFGHIJKLMNOPRSŠTUVZŽ"
+        Dim strCirilica As String = "абцчћдђефгхијклмнопрсштувзжАБЦЧЋДЂЕФГХИЈКЛМНОПРСШТУВЗЖ"
+        Dim strRez As String = strTekst
+        Dim intI, intPoz As Integer
+
+        For intI = 0 To UBound(arstrDvoslovi)
+            strRez = Replace(strRez, arstrDvoslovi(intI), Mid(strDvosloviCirilica, intI + 1, 1))
+        Next
+        LatinicaUCirilicu = ""
+        For intI = 1 To Len(strRez)
+            intPoz = InStr(strLatinica, Mid(strRez, intI, 1))
+            If intPoz > 0 Then
+                LatinicaUCirilicu &= Mid(strCirilica, intPoz, 1)
+            Else
+                LatinicaUCirilicu &= Mid(strRez, intI, 1)
+            End If
+        Next
+    End Function
+
     Public Function ZamenaDugimSamoglasnikom(ByRef strRec As String, ByRef intPozicija As Short) As String
         Dim i, intDuzinaReci, intLokacijaSamoglasnika As Short
         Dim strRez, strTemp, strVowel, strBigVowel As String

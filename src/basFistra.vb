@@ -65,6 +65,13 @@ Module basFistra
     Public Declare Function GetKeyState Lib "user32" (ByVal nVirtKey As Integer) As Short
     Declare Function GetKeyboardLayoutList Lib "user32" Alias "GetKeyboardLayoutList" (ByVal nBuff As Integer, ByRef lpList As Integer) As Integer
 
+    ''' <summary>
+    ''' The folder of PLSR01.dll, written with "\" as every caller appends "\..." to it.
+    ''' </summary>
+    Public Function App_Path() As String
+        App_Path = Replace(IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), "/", "\")
+    End Function
+
     Public Sub EnkriptujTekstove()
 
 

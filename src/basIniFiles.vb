@@ -3,7 +3,6 @@ Option Explicit On
 Module basIniFiles
     Private Declare Unicode Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringW" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
 
-    Private Declare Unicode Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringW" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
 
     Public Sub IniUpisiString(ByRef strFajl As String, ByRef strSekcija As String, ByRef strKljuc As String, ByRef strString As String)
         ' The return value is ignored, so a failed write goes unnoticed.

@@ -16,6 +16,8 @@ Module basUniverzalReg
     Public gstrIdeja3l As String = "" 'kod iz fajla
     Public gintIdeja3g As Integer = 0
     Dim gintIdeja3v As Integer
+    Public gstrImeKomponente As String = ""
+    Public gintRedniKomponente As Short
 
     Public Sub PostaviKorisnika(ByVal strKorisnik As String)
         gstrKorisnik = strKorisnik
