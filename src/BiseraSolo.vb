@@ -706,17 +706,17 @@ DodajSlovo:
                                     ' digit, so each scale entry carries its own count word. Entry
                                     ' 0 is the bare scale word used after hundreds.
                                     Case 2 'hiljade
-                                        If j > 1 Then
+                                        If intStotine > 0 Then
                                             strOneNumber = strOneNumber & " "
                                         End If
                                         strOneNumber = strOneNumber & mudtBrojdef.arudtSveDesetice(Broj.Hiljade).arstrDefinicije(l)
                                     Case 3 ' miliona
-                                        If j > 1 Then
+                                        If intStotine > 0 Then
                                             strOneNumber = strOneNumber & " "
                                         End If
                                         strOneNumber = strOneNumber & mudtBrojdef.arudtSveDesetice(Broj.Milioni).arstrDefinicije(l)
                                     Case 4 ' milijarde
-                                        If j > 1 Then
+                                        If intStotine > 0 Then
                                             strOneNumber = strOneNumber & " "
                                         End If
                                         strOneNumber = strOneNumber & mudtBrojdef.arudtSveDesetice(Broj.Milijarde).arstrDefinicije(l)
@@ -2141,7 +2141,7 @@ DodajSlovo:
             GoTo IzadjiIzStatika
         End If
         mstrDictPath = strXoo
-        mintSpelling = Val(IniProcitajString(mstrGlasSettings, "settings", "spelling"))
+        gintSpelling = Val(IniProcitajString(mstrGlasSettings, "settings", "spelling"))
 IzadjiIzStatika:
     End Sub
     Private Sub ProcitajSimbole()

@@ -883,15 +883,15 @@ SledecePravilo:
                                             End If
                                         End If
                                     Case 2
-                                        If intJ > 1 Then strBroj &= " "
+                                        If intDD > 0 Then strBroj &= " "
                                         ' The scale word is chosen by the units digit, so each
                                         ' scale table holds one form for each final digit.
                                         strBroj &= mudtBrojdef.arudtSveDesetice(5).arstrDefinicije(intC)
                                     Case 3
-                                        If intJ > 1 Then strBroj &= " "
+                                        If intDD > 0 Then strBroj &= " "
                                         strBroj &= mudtBrojdef.arudtSveDesetice(6).arstrDefinicije(intC)
                                     Case 4
-                                        If intJ > 1 Then strBroj &= " "
+                                        If intDD > 0 Then strBroj &= " "
                                         strBroj &= mudtBrojdef.arudtSveDesetice(7).arstrDefinicije(intC)
                                 End Select
 
@@ -2568,7 +2568,7 @@ SledecePravilo:
 
         strKey = "spelling"
         strSection = "settings"
-        mintSpelling = Val(IniProcitajString(mstrGlasSettings, strSection, strKey))
+        gintSpelling = Val(IniProcitajString(mstrGlasSettings, strSection, strKey))
 
     End Sub
 

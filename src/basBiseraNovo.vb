@@ -5,7 +5,6 @@ Imports Microsoft.VisualBasic.Compatibility
 
 Module basBiseraNovo
 
-    Private Declare Function sndPlaySound Lib "winmm.dll" Alias "sndPlaySoundA" (ByVal lpszSoundName As String, ByVal uFlags As Integer) As Integer
 
     ''' <summary>
     ''' intNacin becomes the sndPlaySound flags; the default 1 plays asynchronously, so this returns
