@@ -16,21 +16,6 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     Private Const gconTestiranje As Boolean = False
     Private gstrTekst As String
     Private Const mintBrojSekcija As Short = 6 'broj sekcija u binarnom fajlu zaglavlja kolekcije
-    ''' <summary>
-    ''' EM_GETSEL writes the selection start and end into the integers that wParam and lParam point
-    ''' to, so this declaration passes them ByRef. SendMessage0 passes plain values.
-    ''' </summary>
-    Private Declare Function SendMessage1 Lib "user32" Alias "SendMessageA" _
-            (ByVal hwnd As Integer, _
-            ByVal wMsg As Integer, _
-            ByRef wParam As Integer, _
-            ByRef lParam As Integer) _
-            As Integer
-    Private Declare Function SendMessage0 Lib "user32" Alias "SendMessageA" _
-        (ByVal hwnd As Integer, _
-        ByVal wMsg As Integer, _
-        ByVal wParam As Integer, _
-        ByVal lParam As Integer) As Integer
 
     Private Declare Function GetFocus Lib "user32" () As Integer
 

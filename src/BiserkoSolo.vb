@@ -279,8 +279,6 @@ Imports Microsoft.VisualBasic.Compatibility
 
 #Region "USEER-DEFINED PUBLIC PROCEDURES DECLARATION"
 
-    Private Declare Function SendMessage1 Lib "user32" Alias "SendMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, ByRef wParam As Integer, ByRef lParam As Integer) As Integer
-    Private Declare Function SendMessage0 Lib "user32" Alias "SendMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
     Private Declare Function GetFocus Lib "user32" () As Integer
 
     ''' <summary>

@@ -62,7 +62,6 @@ Module basFistra
     End Enum
 
 
-    Public Declare Function GetKeyState Lib "user32" (ByVal nVirtKey As Integer) As Short
     Declare Function GetKeyboardLayoutList Lib "user32" Alias "GetKeyboardLayoutList" (ByVal nBuff As Integer, ByRef lpList As Integer) As Integer
 
     ''' <summary>
