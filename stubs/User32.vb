@@ -21,7 +21,6 @@ Public Module User32
     ''' </summary>
     Public Function SendMessage1(ByVal hwnd As Integer, ByVal wMsg As Integer, ByRef wParam As Integer, ByRef lParam As Integer) As Integer
         Dim txtPolje As System.Windows.Forms.TextBoxBase = Polje(hwnd)
-        If wMsg <> EM_GETSEL Then Return SendMessage0(hwnd, wMsg, wParam, lParam)
         wParam = txtPolje.SelectionStart
         lParam = txtPolje.SelectionStart + txtPolje.SelectionLength
         Return (lParam << 16) Or (wParam And &HFFFF)
