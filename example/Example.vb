@@ -16,12 +16,11 @@ Module Example
                 Dim intStrana As Integer = CInt(arstrDelovi(3))
                 Dim objRezultat As Object = objGovornik.FisPage(intHwnd, intStrana)
                 Console.WriteLine(objRezultat & " page " & intStrana & " caret " & txtPolje.SelectionStart)
-                strLinija = Console.ReadLine()
-                Continue Do
+            Else
+                Dim arobjArgumenti(UBound(arstrDelovi) - 1) As Object
+                Array.Copy(arstrDelovi, 1, arobjArgumenti, 0, arobjArgumenti.Length)
+                Console.WriteLine(CallByName(objGovornik, arstrDelovi(0), CallType.Method, arobjArgumenti))
             End If
-            Dim arobjArgumenti(UBound(arstrDelovi) - 1) As Object
-            Array.Copy(arstrDelovi, 1, arobjArgumenti, 0, arobjArgumenti.Length)
-            Console.WriteLine(CallByName(objGovornik, arstrDelovi(0), CallType.Method, arobjArgumenti))
             strLinija = Console.ReadLine()
         Loop
     End Sub
