@@ -1193,12 +1193,14 @@ DodajSlovo:
     ''' Order matters. Filtering runs first so later stages see mapped characters. PripremiTekst
     ''' must split numbers off before BrojUTekst, and numbers must be words before RecUSlova, which
     ''' would otherwise spell digit strings as vowel-less words. Mode 12 first translates position
-    ''' words, and when ObradaZvukom returns True the result is empty.
+    ''' words, and when ObradaZvukom returns True the result is empty. So is it when the language
+    ''' data did not load (gintError other than 0 and 20).
     ''' </summary>
     Public Function ObradaTeksta(ByRef strTekst As String, ByRef intNacin As Short) As String
         If Not ReciZ1() Then
             ObradaTeksta = "ID programa za registraciju je " + gstrIdeja2
         End If
+        If gintError <> 0 And gintError <> 20 Then Return ""
         If ObradaZvukom(strTekst, intNacin) Then
             ObradaTeksta = ""
         Else

@@ -1460,6 +1460,9 @@ SledecePravilo:
             ObradaTeksta = "ID programa za registraciju je " & gstrIdeja2
         End If
 
+        ' Without the language data (gintError other than 0 and 20) the result is empty.
+        If gintError <> 0 And gintError <> 20 Then Return ""
+
         ' Text that ObradaZvukom handles yields an empty result.
         If ObradaZvukom(strTekst, intNacin) = True Then
             ObradaTeksta = ""

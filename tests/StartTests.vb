@@ -12,16 +12,20 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub AMissingLanguageFileGivesItsOwnCode()
-        Dim strFajl As String = PLSR01.App_Path().Replace("\", "/") & "/language settings/languages/BiserkoSolo/numbers.ini"
-        IO.File.Move(strFajl, strFajl & ".skriven")
-        Try
-            Dim objBiserko As Object = New PLSR01.BiserkoSolo()
-            Assert.Equal(16S, objBiserko.ProbaFistre())
-        Finally
-            IO.File.Move(strFajl & ".skriven", strFajl)
-        End Try
-        Assert.Equal(20S, New PLSR01.BiserkoSolo().ProbaFistre())
+    Public Sub AMissingLanguageFileGivesItsOwnCodeAndEmptyText()
+        For Each strGovornik As String In {"BiseraSolo", "BiserkoSolo"}
+            Dim strFajl As String = PLSR01.App_Path().Replace("\", "/") & "/language settings/languages/" & strGovornik & "/numbers.ini"
+            IO.File.Move(strFajl, strFajl & ".skriven")
+            Try
+                Dim objGovornik As Object = CreateObject("PLSR01." & strGovornik)
+                Assert.Equal(16S, objGovornik.ProbaFistre())
+                Assert.Equal("", objGovornik.ObradaTeksta("Dobar dan", 0S))
+                Assert.Equal("", objGovornik.ReciSve("Dobar dan.", 2S))
+            Finally
+                IO.File.Move(strFajl & ".skriven", strFajl)
+            End Try
+            Assert.Equal(20S, CreateObject("PLSR01." & strGovornik).ProbaFistre())
+        Next
     End Sub
 
     <Fact>
