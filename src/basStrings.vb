@@ -520,6 +520,7 @@ Module basStrings
         Dim blnLeviInvert As Boolean
         Dim blnDesniPocetak As Boolean
         Dim blnDesniInvert As Boolean
+        Dim lngDesni As Integer
 
         blnLeviPocetak = intStartNacin < 0
         blnLeviKraj = intLeviNacin < 0
@@ -560,8 +561,9 @@ Module basStrings
             End If
 
             If blnLeviInvert = False Then
-                ' Outside mode 2 the part starts just after the left marker.
-                y = y + Len(strLevi)
+                ' Outside mode 2 the part starts just after the left marker that was found; a
+                ' marker not found leaves y at 0.
+                y = y + DuzinaNadjenogNiza(strTmp, strLevi, y)
             End If
 
             If y > lngDuz Then
@@ -573,9 +575,10 @@ Module basStrings
             ElseIf blnDesniPocetak = True Then
                 z = SadrziNekiOdNizovaRev(strTmp, strDesni, x)
             End If
+            lngDesni = DuzinaNadjenogNiza(strTmp, strDesni, z)
 
             If blnDesniInvert = True Then
-                z = z + Len(strDesni)
+                z = z + lngDesni
             End If
 
             ' Step back one so z is the last character before the right marker, or the marker's
@@ -615,9 +618,9 @@ lblNastavi:
 
             If blnLeviPocetak = False Then
                 If blnDesniPocetak = False Then
-                    strTmp = stringChopLeft(strTmp, z + Len(strDesni) - 1)
+                    strTmp = stringChopLeft(strTmp, z + lngDesni - 1)
                 Else
-                    strTmp = stringChopLeft(strTmp, x + Len(strStart) - 1)
+                    strTmp = stringChopLeft(strTmp, x + DuzinaNadjenogNiza(strTmp, strStart, x) - 1)
                 End If
             ElseIf blnLeviPocetak = True Then
                 If blnLeviKraj = True Then
@@ -631,6 +634,21 @@ lblCont:
         Loop
 
         StringIzmedju = strOut
+    End Function
+    Private Function DuzinaNadjenogNiza(ByRef strText As String, ByRef strNizovi As String, ByVal lngPozicija As Integer) As Integer
+        'Vraca duzinu prvog podstringa iz niza strNizovi koji pocinje na poziciji lngPozicija u tekstu strText
+        'Ako nema podstringa, vraca 0
+        Dim strTmp() As String
+        Dim i As Integer
+
+        If lngPozicija < 1 Then Exit Function
+        strTmp = Split(strNizovi, "|")
+        For i = 0 To UBound(strTmp)
+            If Mid(strText, lngPozicija, Len(strTmp(i))) = strTmp(i) Then
+                DuzinaNadjenogNiza = Len(strTmp(i))
+                Exit Function
+            End If
+        Next i
     End Function
     Public Function SegmentiOdDo(ByRef strText As String, ByRef strSeparator As String, ByRef intOd As Short, ByRef intDo As Short) As String
         'Izdvaja segmente od, do indeksa vrednosti ukljucujuci obe vrednosti

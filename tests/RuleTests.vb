@@ -58,5 +58,9 @@ Public Class RuleTests
         Assert.Equal("abcd", PLSR01.stringChopRight("abcdef", 2))
         Assert.Equal("c", PLSR01.StringSegment("a,b,c", ",", -1S))
         Assert.Equal("", PLSR01.StringSegment("a,b,c", ",", 4S))
+        Assert.Equal("12", PLSR01.StringIzmedju("x=12;", "", 1S, "=|:", 1S, ";", 1S))
+        Assert.Equal("", PLSR01.StringIzmedju("abcdef;", "", 1S, "=", 1S, ";", 1S))
+        Assert.Equal("12>", PLSR01.StringIzmedju("<12>;", "", 1S, "<", 1S, ">|;", 2S))
+        Assert.Equal("12|$34", PLSR01.StringIzmedju("<12><34>", "", 1S, "<", 1S, ">|;;;;", 1S))
     End Sub
 End Class
