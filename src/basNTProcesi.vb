@@ -42,7 +42,7 @@ Module basNTProcesi
                 Ret = EnumProcessModules(hProcess, hModule(1), 200, cbNeededModules)
                 If Ret Then
                     ModuleName = Space(MAX_PATH)
-                    nSize = 500
+                    nSize = MAX_PATH
                     Ret = GetModuleFileNameExA(hProcess, hModule(1), ModuleName, nSize)
                     ' Ret is the number of characters copied, so a failed call yields an empty
                     ' string.
