@@ -39,9 +39,9 @@ Module basIniFiles
 
         strLin = "[" & LCase(strSekcija) & "]"
 
-        ' The header match is case-insensitive, and its first occurrence anywhere in the text is
+        ' The header match is case-insensitive, and its first occurrence at the start of a line is
         ' taken as the section start.
-        intPoz = InStr(LCase(strTxt), strLin)
+        intPoz = InStr(vbCrLf & LCase(strTxt), vbCrLf & strLin)
 
         If intPoz <= 0 Then
             IniProcitajSekciju = ""
