@@ -898,7 +898,7 @@ DodajSlovo:
                 Else
                     intIztaci = InStrRev(gstrTekst, "...")
                     If intIztaci > 0 Then
-                        If Mid(gstrTekst, intIztaci + 1, 1) = Chr(34) Then
+                        If Mid(gstrTekst, intIztaci + 3, 1) = Chr(34) Then
                             intTemp = intIztaci + 3
                         Else
                             ' +2 takes in all three dots of the "...".

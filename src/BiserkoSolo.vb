@@ -1089,7 +1089,7 @@ SledecePravilo:
 
                     intPos1 = InStrRev(gstrTekst, "...")
                     If intPos1 > 0 Then
-                        If Mid(gstrTekst, intPos1 + 1, 1) = Chr(&H22) Then
+                        If Mid(gstrTekst, intPos1 + 3, 1) = Chr(&H22) Then
                             intPos2 = intPos1 + 3
                         Else
                             ' The chunk ends on the last of the three dots.
