@@ -1484,10 +1484,10 @@ DodajSlovo:
         intProba0 = SendMessage0(hwnd, EM_LINEFROMCHAR, lngStart, 0) + 1
         lngEndLine = SendMessage0(hwnd, EM_GETLINECOUNT, 0, 0)
         ' The last line's first character index plus its length gives the end of the text, e.g. a
-        ' last line starting at 4000 with 500 characters gives 4499, which is page 3.
+        ' last line starting at 4000 with 500 characters gives 4500, which is page 3.
         lngStartLine = SendMessage0(hwnd, EM_LINEINDEX, lngEndLine - 1, 0)
         intTest = SendMessage0(hwnd, EM_LINELENGTH, lngStartLine, 0)
-        lngEndText = lngStartLine + intTest - 1
+        lngEndText = lngStartLine + intTest
         ' Assigning the quotient to a Short rounds it, and adding 1 when the result is below the
         ' quotient yields the ceiling either way. A selection start of 1999 gives page 1; 2000
         ' gives page 2.

@@ -1856,7 +1856,7 @@ SledecePravilo:
         intLines = SendMessage0(hwnd, EM_GETLINECOUNT, 0, 0)
         lngStart = SendMessage0(hwnd, EM_LINEINDEX, intLines - 1, 0)
         intLineLength = SendMessage0(hwnd, EM_LINELENGTH, lngStart, 0)
-        lngKraj = lngStart + intLineLength - 1
+        lngKraj = lngStart + intLineLength
         ' Assigning to a Short rounds, and the check adds one when rounding went down, so the
         ' result is the ceiling: 2500 gives 2, 3500 gives 2.
         intMaxPage = lngKraj / 2000
