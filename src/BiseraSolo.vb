@@ -193,9 +193,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     ''' code of the first missing file.
     ''' </summary>
     Public Function ProbaFistre() As Short
-        Dim intError As Short
-        intError = gintError
-        ProbaFistre = intError
+        ProbaFistre = gintError
     End Function
     ''' <summary>
     ''' Language data is loaded only when gintError is 0 or 20; on any other code the tables stay
@@ -288,8 +286,6 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim intPozicijaLevaUTelu As Short
         strTempText = ""
         intBrojPoziva = intBrojPoziva + 1
-        If intBrojPoziva Mod 10 = 0 Then
-        End If
         intBrojPredfiltera = mint1BrojPredfiltera
         ' Text longer than 32767 characters does not fit the Short counter and raises an
         ' OverflowException.
@@ -447,7 +443,6 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     Private Sub RecUSlova(ByRef strTekst As String)
         Dim arstrSamoglasnici As String
         Dim intDuzinaSamoglasnika As Short
-        Dim intRedniSamoglasnik As Short
         Dim strPrethodniSegment As String = ""
         Dim strTekuciSegment As String
         Dim intDuzinaSegmentaReci As Short
@@ -455,15 +450,9 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim blnSamoglasnikJePronadjen As Boolean
         Dim intIndexSegmenta As Integer
         Dim intPozicija As Short
-        Dim strSQL As String
-        Dim intElementNiza As Integer
         Dim arstrReci() As String
-        Dim lngIndexElementa As Integer
-        Dim blnInitialTextCall As Boolean
         Dim intRecnik As Short
         Dim intMarker() As Short
-        Dim intObrada As Short
-        Dim intRegistracija As Short
         Dim blnDaLiJeRecnik As Boolean
         Dim blnDaLiObradaSloga As Boolean
         Dim strNovaRec As String
@@ -556,9 +545,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     ''' and letters with no matching rule, are copied unchanged.
     ''' </summary>
     Private Sub PripremiIzgovor(ByRef strTekst As String)
-        Dim intGrupa As Short
         Dim intRedniBrojPravila As Short
-        Dim intBrojPravila As Short
         Dim intDuzinaTeksta As Short
         Dim intPozicijaTeksta As Short
         Dim intRedniBrojSlova As Short
@@ -566,16 +553,6 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim strSlovo As String
         Dim strNoveSlova() As String
         Dim intPozicija1Slova As Short
-        Dim blnZadnjePravilo As Boolean
-        Dim blnZadnjeUllz As Boolean
-        Dim blnZadnjeUllp As Boolean
-        Dim blnZadnjeIllz As Boolean
-        Dim blnZadnjeIllp As Boolean
-        Dim blnSpace As Boolean
-        Dim arintPozicija() As Short
-        Dim arintGrupa() As Short
-        Dim intPozicijaGrupe As Short
-        Dim strZvuk As String
         Dim strSbuka As String
         strTempText = ""
         ReDim strNoveSlova(5)
@@ -629,16 +606,13 @@ DodajSlovo:
         Static intBrojPoziva As Integer
         Dim strNumberText As String, strReci() As String, strOneNumber As String
         Dim i As Short, j As Short, k As Short, l As Short, intDigits As Short
-        Dim intDef() As Short, intStotine As Short, intPart As Short
-        Dim intDul1 As Short, intDul2 As Short, intCiklus As Short
+        Dim intDef() As Short, intStotine As Short
+        Dim intDul1 As Short, intDul2 As Short
         Dim strNovaRec As String
-        Dim strTasteri As String
         Dim strDefinicija As String
         Dim intStopa As Short
         strNovaRec = ""
         intBrojPoziva = intBrojPoziva + 1
-        If intBrojPoziva Mod 25 = 0 Then
-        End If
         intStopa = Val(IniProcitajString(mstrGovornikSettings, "basics", "cifre"))
         strReci = Split(strTekst, " ")
         intDul2 = UBound(strReci) + 1
@@ -787,7 +761,6 @@ DodajSlovo:
         Dim arstrReci() As String
         Dim intDuzinaNiza As Short
         Dim intRedniBrojElementaNiza As Short
-        Dim strDef As String
         Dim strRec As String
         Dim strNovaRec As String
         strNovaRec = ""
@@ -850,10 +823,8 @@ DodajSlovo:
                 Optional ByRef intNacin As Short = 0 _
             )
         Dim strFajlPut As String
-        Dim strXoo As String
         Dim strZvuk As String
         strFajlPut = mstrLSPut & "\test.txt"
-        strXoo = TekstIzFajla(strFajlPut)
         strZvuk = strText & vbCrLf
         If intNacin > 0 Then
             strZvuk = strZvuk & " (" & VB6.Format(intNacin) & ")"
@@ -868,7 +839,6 @@ DodajSlovo:
     Private Function Presek() As Short
         Dim intTemp As Short
         Dim intIztaci As Short
-        Dim strTekst As String
         intIztaci = 0
         intTemp = 0
         If IsNumeric(Right(gstrTekst, 1)) Then
@@ -944,10 +914,7 @@ DodajSlovo:
     ''' Returns a trimmed copy and leaves the argument itself unchanged.
     ''' </summary>
     Public Function Proba(ByRef strPolazni As String) As String
-        Dim strOvo As String
-        strOvo = strPolazni
-        strOvo = Trim(strOvo)
-        Proba = strOvo
+        Proba = Trim(strPolazni)
     End Function
 
     ''' <summary>
@@ -966,11 +933,8 @@ DodajSlovo:
         Dim intDuzina As Short
         Dim intPozicija As Short
         Dim strSlovo As String
-        Dim strNovoSlovo1 As String
-        Dim strBrojevi As String
         Dim strSeparatori As String
         Dim strTempText As String
-        Dim intRedniBrojSlova As Short
         strTempText = ""
         Dim logPresecanje As String
         Dim strInterpunkcija As String
@@ -984,7 +948,6 @@ DodajSlovo:
         ' three marks.
         UkloniPonavljanja(strTekst)
         intDuzina = Len(strTekst)
-        Dim strKod As String
         If intDuzina = 0 And intNacin <> 34 Then
             strTekst = garstrSimboli(12) 'prazno
             Exit Sub
@@ -1206,7 +1169,6 @@ DodajSlovo:
         Else
             If intNacin = 12 Then
                 strTekst = ObradaPozicije(strTekst)
-            ElseIf intNacin = 23 Then
             End If
             Filtriranje(strTekst)
             PripremiTekst(strTekst, intNacin)
@@ -1235,14 +1197,8 @@ DodajSlovo:
         Dim intDuzina As Short
         Dim intPozicija As Short
         Dim strSlovo As String
-        Dim strNovoSlovo1 As String
-        Dim strBrojevi As String
         Dim strSeparatori As String
         Dim strTempText As String
-        Dim intRedniBrojSlova As Short
-        Dim arstrGlasovi() As String
-        Dim intPozicijaGlasa As Short
-        Dim strKod As String
         Dim logPresecanje As String
         Dim strInterpunkcija As String
 
@@ -1474,9 +1430,8 @@ DodajSlovo:
     ''' </summary>
     Public Function FisPage(ByRef hwnd As Integer, ByRef lngTemp As Integer) As Integer
         Dim intTest As Integer
-        Dim intProba1 As Integer
         Dim intProba0 As Integer, lngEndLine As Integer, lngEndChar As Integer
-        Dim intZadnja As Short, intPrva As Short, strOvo As String
+        Dim intZadnja As Short, intPrva As Short
         Dim lngStart As Integer
         Dim lngEndText As Integer
         Dim lngStartLine As Integer
@@ -1523,7 +1478,6 @@ DodajSlovo:
     ''' filled.
     ''' </summary>
     Private Sub J01ProcitajBrojeve()
-        Dim arstrBrojevi() As String
         Dim i As Short
         Dim j As Short
         Dim str As String
@@ -1554,9 +1508,6 @@ DodajSlovo:
         Dim strSePodeli As String
         Dim strTemp As String
         Dim strProba As String
-        Dim intSegmenti As Short
-        Dim j As Short
-        Dim varIDTastature As Integer
         strSePodeli = Chr(167)
         strTemp = Chr(166)
         strTastatura = mstrKeyboardsPut
@@ -1585,7 +1536,6 @@ DodajSlovo:
         Dim arintIDFitera() As String
         Dim strSve As String
         Dim intDuzinaNiza As Short
-        Dim strProba As String
         Dim saSegmenti() As String
         Dim saVektori() As String
         Dim intSegmenti As Short
@@ -1593,13 +1543,11 @@ DodajSlovo:
         Dim strSePodeli As String
         Dim strTemp1 As String
         Dim strTempKodni As String
-        Dim strTempName As String
         Dim saKodni() As String
         Dim intPrjIzlaz As Short
         Dim i As Short
         Dim j As Short
         Dim varIDFiltera As Integer
-        Dim strVerzijaJezika As String
         Dim strSVerzijaJezika As String
         Dim intPrjVerzija As Short
         Dim strNatPrjVerzija As String
@@ -1655,7 +1603,6 @@ DodajSlovo:
         Dim intNumberOfLines As Short
         Dim i As Short
         Dim strSePodeli As String
-        Dim strTemp2 As String
         Dim saSegmenti() As String
         strSePodeli = Chr(167)
         strTemp = Chr(166)
@@ -1679,7 +1626,6 @@ DodajSlovo:
         Dim saPravila() As String
         Dim strSaznakSlova As String
         Dim saSaznakSlova() As String
-        Dim intSegmenti As Short
         Dim intSlova As Short
         Dim intPravila As Short
         Dim i As Short
@@ -1718,22 +1664,16 @@ DodajSlovo:
         Dim intZaCikluse As Short
         Dim strPocetnoSlovo As String
         Dim intPozicija As Short
-        Dim intPomerajObradePocetkaReci As Short
-        Dim strUlazniSegment As String
         Dim strIzlazniSegment As String
         Dim strIzvorniUkljucenTekst As String
         Dim arstrNiz() As String
         Dim insPozicijaUNizu As Integer
         Dim intPomerajObradeKraja As Short
-        Dim intReturn As Short
         Dim arstrOstatak() As String
         Dim strOstatak As String
-        Dim arstrSegmentReci() As String
         Dim intKolonaBroja As Short
         Dim strNovaRec As String
         Dim intPomerajUReci As Short
-        Dim strSQL As String
-        Dim intElementNiza As Integer
         Dim intLenDict As Short
         intDuzinaReci = Len(strRec)
 
@@ -1830,10 +1770,8 @@ DodajSlovo:
         Dim blnScrollTaster As Boolean
         Dim blnCapsLockTaster As Boolean
         Dim lngIDTastature As Integer
-        Dim bytException As Short
         Dim varBrojTH As Short
         Dim varStatusTastature1 As Short
-        Dim strImeTastature As String
         Dim strPodesavanja As String
         Dim strTemp As String
         Dim strSimbol As String
@@ -2050,8 +1988,6 @@ DodajSlovo:
         Dim strXoo As String
         Dim strFajl As String
         Dim strOvaVerzija As String
-        Dim strOveNarVerzija As String
-        Dim lngBrojac As Integer
         ' When "language defaults" exists, EnkriptujTekstove runs before any file is checked.
         If My.Computer.FileSystem.DirectoryExists(App_Path() & "\language defaults") Then
             EnkriptujTekstove()
@@ -2133,8 +2069,6 @@ IzadjiIzStatika:
     End Sub
     Private Sub ProcitajSimbole()
 
-        Dim saSimboli() As String
-        Dim strTemp As String
         Dim lngIndex As Integer
         Dim intRed As Short
         Dim strVerzijaJezika As String

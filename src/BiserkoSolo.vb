@@ -1036,11 +1036,9 @@ SledecePravilo:
     Private Sub PisiUFajl(ByRef strText As String, Optional ByRef intNacin As Short = 0)
         Dim strPUT As String
         Dim strText0 As String
-        Dim strT As String
 
         ' Output goes to test.txt in the language settings folder.
         strPUT = mstrLSPut & "\test.txt"
-        strT = TekstIzFajla(strPUT)
         strText0 = strText & vbCrLf
         If intNacin > 0 Then strText0 &= " (" & VB6.Format(intNacin) & ")"
         TekstUFajl(strPUT, strText0, 3)
@@ -1137,13 +1135,8 @@ SledecePravilo:
     Public Function Proba(ByRef strPolazni As String) As String
 
 
-        Dim strOdlazni As String
-        strOdlazni = strPolazni
-
         ' Брисање белина са обе стране
-        strOdlazni = Trim(strOdlazni)
-
-        Proba = strOdlazni
+        Proba = Trim(strPolazni)
     End Function
 
     Private Sub PripremiTekst(ByRef strTekst As String, ByRef intNacin As Short)
