@@ -502,13 +502,13 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                     strNovaRec = strNovaRec & Mid(strTekuciSegment, intIndexSegmenta, 1) & " "
                 Next
                 strTekuciSegment = stringChopRight(strNovaRec, 1)
-                intMarker(intRedniSegmentReci) = intMarker(intRedniSegmentReci) + 8
+                intMarker(intRedniSegmentReci) = intMarker(intRedniSegmentReci) + TipReci.bezVokala
             End If
             If intRedniSegmentReci = 2 Then
-                intMarker(intRedniSegmentReci) = intMarker(intRedniSegmentReci) + 16
+                intMarker(intRedniSegmentReci) = intMarker(intRedniSegmentReci) + TipReci.prva
             End If
             If intRedniSegmentReci = intDuzinaSegmentaReci - 1 Then
-                intMarker(intRedniSegmentReci) = intMarker(intRedniSegmentReci) + 32
+                intMarker(intRedniSegmentReci) = intMarker(intRedniSegmentReci) + TipReci.poslednja
             End If
 
             arstrReci(intRedniSegmentReci - 1) = strTekuciSegment
@@ -517,18 +517,18 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             strTekuciSegment = arstrReci(intRedniSegmentReci - 1)
             ' A word flagged 2 is joined to the next word without a space, unless the next word
             ' was spelled or this is the last word.
-            If (intMarker(intRedniSegmentReci) And 2) = 2 Then
-                If (intMarker(intRedniSegmentReci + 1) And 8) = 8 Then
+            If (intMarker(intRedniSegmentReci) And TipReci.proklitika) = TipReci.proklitika Then
+                If (intMarker(intRedniSegmentReci + 1) And TipReci.bezVokala) = TipReci.bezVokala Then
                     strPrethodniSegment = strPrethodniSegment & strTekuciSegment & " "
-                ElseIf (intMarker(intRedniSegmentReci) And 32) = 32 Then
+                ElseIf (intMarker(intRedniSegmentReci) And TipReci.poslednja) = TipReci.poslednja Then
                     strPrethodniSegment = strPrethodniSegment & strTekuciSegment & " "
                 Else
                     strPrethodniSegment = strPrethodniSegment & strTekuciSegment
                 End If
-            ElseIf (intMarker(intRedniSegmentReci) And 1) = 1 Then
-                If (intMarker(intRedniSegmentReci - 1) And 8) = 8 Then
+            ElseIf (intMarker(intRedniSegmentReci) And TipReci.enklitika) = TipReci.enklitika Then
+                If (intMarker(intRedniSegmentReci - 1) And TipReci.bezVokala) = TipReci.bezVokala Then
                     strPrethodniSegment = strPrethodniSegment & strTekuciSegment & " "
-                ElseIf (intMarker(intRedniSegmentReci) And 16) = 16 Then
+                ElseIf (intMarker(intRedniSegmentReci) And TipReci.prva) = TipReci.prva Then
                     strPrethodniSegment = strPrethodniSegment & strTekuciSegment & " "
                 Else
                     strPrethodniSegment = stringChopRight(strPrethodniSegment, 1) & strTekuciSegment & " "
@@ -772,27 +772,27 @@ DodajSlovo:
             Select Case strRec
                 Case "of"
                     If IsNumeric(arstrReci(intRedniBrojElementaNiza - 2)) Then
-                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(13) 'od
+                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(simboli.PositionText) 'od
                     End If
                 Case "item"
                     If IsNumeric(arstrReci(intRedniBrojElementaNiza - 2)) Then
-                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(14) 'točka
+                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(simboli.SingleItemText) 'točka
                     End If
                 Case "items"
                     If IsNumeric(arstrReci(intRedniBrojElementaNiza - 2)) Then
-                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(15)  'točki
+                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(simboli.PluralItemTekst)  'točki
                     End If
                 Case "level"
                     If IsNumeric(arstrReci(intRedniBrojElementaNiza)) Then
-                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(16)  'razina
+                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(simboli.LevelText)  'razina
                     End If
                 Case "row"
                     If IsNumeric(arstrReci(intRedniBrojElementaNiza)) Then
-                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(17)    'red
+                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(simboli.RowText)    'red
                     End If
                 Case "column"
                     If IsNumeric(arstrReci(intRedniBrojElementaNiza)) Then
-                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(18)    'stupac
+                        arstrReci(intRedniBrojElementaNiza - 1) = garstrSimboli(simboli.ColumnText)    'stupac
                     End If
             End Select
         Next
@@ -949,7 +949,7 @@ DodajSlovo:
         UkloniPonavljanja(strTekst)
         intDuzina = Len(strTekst)
         If intDuzina = 0 And intNacin <> 34 Then
-            strTekst = garstrSimboli(12) 'prazno
+            strTekst = garstrSimboli(simboli.BlankText) 'prazno
             Exit Sub
         ElseIf Len(strTekst) < 2 Then
             strTekst = LCase(strTekst)
@@ -972,23 +972,23 @@ DodajSlovo:
             ' other punctuation, 4 zero, 2 other digit, 9 anything else. The tests run in this
             ' order, so "." and "-" never reach the punctuation list.
             If InStr(" ", strSlovo) > 0 Then
-                intKodSlova = 0
+                intKodSlova = TipSlova.Razmak
             ElseIf InStr(logPresecanje, LCase(strSlovo)) > 0 Then
-                intKodSlova = 3
+                intKodSlova = TipSlova.Slovo
             ElseIf InStr("-", strSlovo) > 0 Then
-                intKodSlova = 8
+                intKodSlova = TipSlova.crtica
             ElseIf InStr(".", strSlovo) > 0 Then
-                intKodSlova = 5
+                intKodSlova = TipSlova.Tacka
             ElseIf InStr(strSeparatori, strSlovo) > 0 Then
-                intKodSlova = 10
+                intKodSlova = TipSlova.separator
             ElseIf InStr(strInterpunkcija, strSlovo) > 0 Then
-                intKodSlova = 1 'preskace ih
+                intKodSlova = TipSlova.Interpunkcija 'preskace ih
             ElseIf InStr("0", strSlovo) > 0 Then
-                intKodSlova = 4
+                intKodSlova = TipSlova.Nula
             ElseIf IsNumeric(strSlovo) Then
-                intKodSlova = 2
+                intKodSlova = TipSlova.Cifra
             Else
-                intKodSlova = 9
+                intKodSlova = TipSlova.Nepoznato
             End If
             strNovoSlovo(intPozicija) = strSlovo
             intKod(intPozicija) = intKodSlova
@@ -999,84 +999,84 @@ DodajSlovo:
             blnDesniBeli = False
             blnSpace = False
             Select Case intKod(intPozicija)
-                Case 3 'LSlovo
+                Case TipSlova.Slovo 'LSlovo
                     Select Case intKod(intPozicija + 1)
-                        Case 3 'Lsleovo
+                        Case TipSlova.Slovo 'Lsleovo
                             ' A lowercase letter followed by an uppercase one gets a space between
                             ' them, e.g. "noviSad" yields "novi sad".
                             If InStr(strNovoSlovo(intPozicija), LCase(strNovoSlovo(intPozicija))) Then
                                 If InStr(strNovoSlovo(intPozicija + 1), UCase(strNovoSlovo(intPozicija + 1))) Then
                                     blnLevBeli = True 'PO SRPSKOM RECNIKU U to slucaju je lSlovo a ne Lslovo
-                                    intKod(intPozicija) = 0
+                                    intKod(intPozicija) = TipSlova.Razmak
                                 End If
                             End If
                         ' A letter directly followed by a digit or hyphen is split from it, e.g.
                         ' "abc12" gives "abc 12".
-                        Case 2, 4, 8
+                        Case TipSlova.Cifra, TipSlova.Nula, TipSlova.crtica
                             blnLevBeli = True
-                            intKod(intPozicija) = 0
+                            intKod(intPozicija) = TipSlova.Razmak
                     End Select
-                Case 2, 4 'Broj
+                Case TipSlova.Cifra, TipSlova.Nula 'Broj
                     Select Case intKod(intPozicija + 1)
                         ' A digit followed by a period or separator gets a closing marker.
                         ' Followed by anything but a digit, zero or space, it gets a space.
-                        Case 2, 4, 0
-                        Case 5, 10
+                        Case TipSlova.Cifra, TipSlova.Nula, TipSlova.Razmak
+                        Case TipSlova.Tacka, TipSlova.separator
                             blnDesniBeli = True
                         Case Else
                             blnLevBeli = True
-                            intKod(intPozicija) = 0
+                            intKod(intPozicija) = TipSlova.Razmak
                     End Select
-                Case 5 'Separator
+                Case TipSlova.Tacka 'Separator
                     ' A period after a digit or letter stays, wrapped in markers. Anywhere else it
                     ' becomes a space.
                     Select Case intKod(intPozicija - 1)
-                        Case 2, 3, 4
+                        Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             'uzima se za tacku u brojevima ali i za kraj recenice
                             blnLevNavodnik = True
                             blnDesniBeli = True
                         Case Else
                             strNovoSlovo(intPozicija) = " "
-                            intKod(intPozicija) = 0
+                            intKod(intPozicija) = TipSlova.Razmak
                     End Select
-                Case 8 'minus
+                Case TipSlova.crtica 'minus
                     blnLevBeli = True
-                Case 10
+                Case TipSlova.separator
                     Select Case intKod(intPozicija - 1)
-                        Case 2, 3, 4
+                        Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             'uzima se za tacku u brojevima ali i za kraj recenice
                             blnLevNavodnik = True
                             blnDesniBeli = True
                         Case Else
                             strNovoSlovo(intPozicija) = " "
-                            intKod(intPozicija) = 0
+                            intKod(intPozicija) = TipSlova.Razmak
                     End Select
                 ' A space is dropped when followed by another space, by a separator, or by a
                 ' period and a space. It takes the class of the character before it so the next
                 ' character's look-back skips over it; in "5 ." the period still sees the digit.
-                Case 0
+                Case TipSlova.Razmak
                     Select Case intKod(intPozicija + 1)
-                        Case 0
+                        Case TipSlova.Razmak
                             blnSpace = True
                             intKod(intPozicija) = intKod(intPozicija - 1)
-                        Case 5
+                        Case TipSlova.Tacka
                             Select Case intKod(intPozicija + 2)
-                                Case 0
+                                Case TipSlova.Razmak
                                     blnSpace = True
                                     intKod(intPozicija) = intKod(intPozicija - 1)
                             End Select
-                        Case 10
+                        Case TipSlova.separator
                             blnSpace = True
                             intKod(intPozicija) = intKod(intPozicija - 1)
                     End Select
                 ' Other punctuation is kept and wrapped in " ' " markers.
-                Case 1
+                Case TipSlova.Interpunkcija
                     blnLevNavodnik = True
                     blnDesniBeli = True
                 ' Characters outside all lists become spaces.
-                Case 9
+                Case TipSlova.Nepoznato
                     strNovoSlovo(intPozicija) = " "
-                    intKod(intPozicija) = 0
+                    intKod(intPozicija) = TipSlova.Razmak
             End Select
             If blnLevNavodnik Then strTempText = strTempText & " ' "
             If Not blnSpace Then strTempText = strTempText & strNovoSlovo(intPozicija)
@@ -1215,24 +1215,24 @@ DodajSlovo:
         For intPozicija = 1 To intDuzina
             strSlovo = Mid(strTekst, intPozicija, 1)
             If InStr(" ", strSlovo) > 0 Then
-                intKodSlova = 0
+                intKodSlova = TipSlova.Razmak
             ElseIf InStr(logPresecanje, LCase(strSlovo)) > 0 Then
-                intKodSlova = 3
+                intKodSlova = TipSlova.Slovo
             ElseIf InStr("-", strSlovo) > 0 Then
-                intKodSlova = 8
+                intKodSlova = TipSlova.crtica
             ElseIf InStr(".", strSlovo) > 0 Then
-                intKodSlova = 5
+                intKodSlova = TipSlova.Tacka
             ElseIf InStr(strSeparatori, strSlovo) > 0 Then
-                intKodSlova = 10
+                intKodSlova = TipSlova.separator
             ElseIf InStr(strInterpunkcija, strSlovo) > 0 Then
                 strSlovo = " "
-                intKodSlova = 0 'preskace ih
+                intKodSlova = TipSlova.Razmak 'preskace ih
             ElseIf InStr("0", strSlovo) > 0 Then
-                intKodSlova = 4
+                intKodSlova = TipSlova.Nula
             ElseIf IsNumeric(strSlovo) Then
-                intKodSlova = 2
+                intKodSlova = TipSlova.Cifra
             Else
-                intKodSlova = 9
+                intKodSlova = TipSlova.Nepoznato
             End If
             strNovoSlovo(intPozicija) = strSlovo
             intKod(intPozicija) = intKodSlova
@@ -1243,87 +1243,87 @@ DodajSlovo:
             blnDesniBeli = False
             blnSpace = False
             Select Case intKod(intPozicija)
-                Case 3 'LSlovo
+                Case TipSlova.Slovo 'LSlovo
                     Select Case intKod(intPozicija + 1)
-                        Case 3 'Lsleovo
+                        Case TipSlova.Slovo 'Lsleovo
                             If InStr(strNovoSlovo(intPozicija), LCase(strNovoSlovo(intPozicija))) Then
                                 If InStr(strNovoSlovo(intPozicija + 1), UCase(strNovoSlovo(intPozicija + 1))) Then
                                     blnLevBeli = True 'PO SRPSKOM RECNIKU U to slucaju je lSlovo a ne Lslovo
-                                    intKod(intPozicija) = 0
+                                    intKod(intPozicija) = TipSlova.Razmak
                                 End If
                             End If
-                        Case 2, 4, 8
+                        Case TipSlova.Cifra, TipSlova.Nula, TipSlova.crtica
                             blnLevBeli = True
-                            intKod(intPozicija) = 0
+                            intKod(intPozicija) = TipSlova.Razmak
                     End Select
-                Case 2, 4 'Broj
+                Case TipSlova.Cifra, TipSlova.Nula 'Broj
                     Select Case intKod(intPozicija + 1)
-                        Case 2, 4, 0
-                        Case 5, 10
+                        Case TipSlova.Cifra, TipSlova.Nula, TipSlova.Razmak
+                        Case TipSlova.Tacka, TipSlova.separator
                             blnDesniBeli = True
                         Case Else
                             blnLevBeli = True
-                            intKod(intPozicija) = 0
+                            intKod(intPozicija) = TipSlova.Razmak
                     End Select
-                Case 5 'Separator je tacka
+                Case TipSlova.Tacka 'Separator je tacka
                     Select Case intKod(intPozicija - 1)
-                        Case 2, 3, 4
+                        Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             Select Case intKod(intPozicija + 1)
-                                Case 0
+                                Case TipSlova.Razmak
                                     blnLevNavodnik = True
                                     blnDesniBeli = True
                                 Case Else
-                                    strNovoSlovo(intPozicija) = " " & Replace(garstrSimboli(2), "tsch", "č") & " "
-                                    intKod(intPozicija) = 0 '1 -gov ostalo, prekida slogove
+                                    strNovoSlovo(intPozicija) = " " & Replace(garstrSimboli(simboli.MidwordPeriodText), "tsch", "č") & " "
+                                    intKod(intPozicija) = TipSlova.Razmak '1 -gov ostalo, prekida slogove
                             End Select
                         Case Else
                             strNovoSlovo(intPozicija) = " "
-                            intKod(intPozicija) = 0
+                            intKod(intPozicija) = TipSlova.Razmak
                     End Select
-                Case 8 'minus
+                Case TipSlova.crtica 'minus
                     Select Case intKod(intPozicija + 1)
-                        Case 2, 4
-                            strNovoSlovo(intPozicija) = garstrSimboli(8) & " "
-                        Case 5
+                        Case TipSlova.Cifra, TipSlova.Nula
+                            strNovoSlovo(intPozicija) = garstrSimboli(simboli.NumericNegatorText) & " "
+                        Case TipSlova.Tacka
                             Select Case intKod(intPozicija + 2)
-                                Case 2, 4
-                                    strNovoSlovo(intPozicija) = garstrSimboli(8) & " "
+                                Case TipSlova.Cifra, TipSlova.Nula
+                                    strNovoSlovo(intPozicija) = garstrSimboli(simboli.NumericNegatorText) & " "
                             End Select
-                        Case 3
+                        Case TipSlova.Slovo
                             blnLevBeli = True
-                            intKod(intPozicija) = 0
+                            intKod(intPozicija) = TipSlova.Razmak
                     End Select
-                Case 10
+                Case TipSlova.separator
                     Select Case intKod(intPozicija - 1)
-                        Case 2, 3, 4
+                        Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             'uzima se za tacku u brojevima ali i za kraj recenice
                             blnLevNavodnik = True
                             blnDesniBeli = True
                         Case Else
                             strNovoSlovo(intPozicija) = " "
-                            intKod(intPozicija) = 0
+                            intKod(intPozicija) = TipSlova.Razmak
                     End Select
-                Case 0
+                Case TipSlova.Razmak
                     Select Case intKod(intPozicija + 1)
-                        Case 0
+                        Case TipSlova.Razmak
                             blnSpace = True
                             intKod(intPozicija) = intKod(intPozicija - 1)
-                        Case 5
+                        Case TipSlova.Tacka
                             Select Case intKod(intPozicija + 2)
-                                Case 0
+                                Case TipSlova.Razmak
                                     blnSpace = True
                                     intKod(intPozicija) = intKod(intPozicija - 1)
                             End Select
-                        Case 10
+                        Case TipSlova.separator
                             blnSpace = True
                             intKod(intPozicija) = intKod(intPozicija - 1)
                     End Select
-                Case 1
+                Case TipSlova.Interpunkcija
                     blnLevNavodnik = True
                     blnDesniBeli = True
-                Case 9
+                Case TipSlova.Nepoznato
                     strNovoSlovo(intPozicija) = " "
-                    intKod(intPozicija) = 0
+                    intKod(intPozicija) = TipSlova.Razmak
             End Select
             If blnLevNavodnik Then strTempText = strTempText & " ' "
             If Not blnSpace Then strTempText = strTempText & strNovoSlovo(intPozicija)
@@ -1909,7 +1909,7 @@ DodajSlovo:
                         End If
                     End If
                 Case 57
-                    strRezultat = strPodesavanja & garstrSimboli(10)
+                    strRezultat = strPodesavanja & garstrSimboli(simboli.SpaceText)
                 ' Clearing strImeTastera leaves only the modifier prefix for the lock keys.
                 Case 58, 69, 70
                     'izbnjava konflikt bez aplikacije

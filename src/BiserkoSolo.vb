@@ -690,16 +690,16 @@ Imports Microsoft.VisualBasic.Compatibility
                 strRec = stringChopRight(strI, lngDuzina)
                 ' Bit 8 marks a spelled-out word, 16 the first word and 32 the last word. The low
                 ' bits come from Recnik.
-                arintRec(intI) = arintRec(intI) + 8
+                arintRec(intI) = arintRec(intI) + TipReci.bezVokala
             End If
 
 
             If intI = 2 Then
-                arintRec(intI) = arintRec(intI) + 16
+                arintRec(intI) = arintRec(intI) + TipReci.prva
             End If
 
             If intI = intUB - 1 Then
-                arintRec(intI) = arintRec(intI) + 32
+                arintRec(intI) = arintRec(intI) + TipReci.poslednja
             End If
 
 
@@ -711,18 +711,18 @@ Imports Microsoft.VisualBasic.Compatibility
         ' "y" with bit 1 gives "xy ".
         For intI = 2 To intUB - 1
             strRec = arstrRec(intI - 1)
-            If (arintRec(intI) And 2) = 2 Then
-                If (arintRec(intI + 1) And 8) = 8 Then
+            If (arintRec(intI) And TipReci.proklitika) = TipReci.proklitika Then
+                If (arintRec(intI + 1) And TipReci.bezVokala) = TipReci.bezVokala Then
                     strNovaRec = strNovaRec & strRec & " "
-                ElseIf (arintRec(intI) And 32) = 32 Then
+                ElseIf (arintRec(intI) And TipReci.poslednja) = TipReci.poslednja Then
                     strNovaRec = strNovaRec & strRec & " "
                 Else
                     strNovaRec = strNovaRec & strRec
                 End If
-            ElseIf (arintRec(intI) And 1) = 1 Then
-                If (arintRec(intI - 1) And 8) = 8 Then
+            ElseIf (arintRec(intI) And TipReci.enklitika) = TipReci.enklitika Then
+                If (arintRec(intI - 1) And TipReci.bezVokala) = TipReci.bezVokala Then
                     strNovaRec = strNovaRec & strRec & " "
-                ElseIf (arintRec(intI) And 16) = 16 Then
+                ElseIf (arintRec(intI) And TipReci.prva) = TipReci.prva Then
                     strNovaRec = strNovaRec & strRec & " "
                 Else
                     lngDuzina = 1
@@ -996,17 +996,17 @@ SledecePravilo:
                     ' "of", "item" and "items" need a number before them, while "level", "row" and
                     ' "column" need a number after. For example, "3 of 10" becomes 3, symbol 13,
                     ' then 10.
-                    If IsNumeric(arstrRej(intI - 2)) Then arstrRej(intI - 1) = garstrSimboli(13)
+                    If IsNumeric(arstrRej(intI - 2)) Then arstrRej(intI - 1) = garstrSimboli(simboli.PositionText)
                 Case "item"
-                    If IsNumeric(arstrRej(intI - 2)) Then arstrRej(intI - 1) = garstrSimboli(14)
+                    If IsNumeric(arstrRej(intI - 2)) Then arstrRej(intI - 1) = garstrSimboli(simboli.SingleItemText)
                 Case "items"
-                    If IsNumeric(arstrRej(intI - 2)) Then arstrRej(intI - 1) = garstrSimboli(15)
+                    If IsNumeric(arstrRej(intI - 2)) Then arstrRej(intI - 1) = garstrSimboli(simboli.PluralItemTekst)
                 Case "level"
-                    If IsNumeric(arstrRej(intI)) Then arstrRej(intI - 1) = garstrSimboli(16)
+                    If IsNumeric(arstrRej(intI)) Then arstrRej(intI - 1) = garstrSimboli(simboli.LevelText)
                 Case "row"
-                    If IsNumeric(arstrRej(intI)) Then arstrRej(intI - 1) = garstrSimboli(17)
+                    If IsNumeric(arstrRej(intI)) Then arstrRej(intI - 1) = garstrSimboli(simboli.RowText)
                 Case "column"
-                    If IsNumeric(arstrRej(intI)) Then arstrRej(intI - 1) = garstrSimboli(18)
+                    If IsNumeric(arstrRej(intI)) Then arstrRej(intI - 1) = garstrSimboli(simboli.ColumnText)
             End Select
         Next intI
 
@@ -1173,7 +1173,7 @@ SledecePravilo:
         If intLUK = 0 And (intNacin <> 34) Then
             ' Empty text outside mode 34 becomes symbol 12. In mode 34 it falls to the next branch
             ' and stays empty.
-            strTekst = garstrSimboli(12)
+            strTekst = garstrSimboli(simboli.BlankText)
             Exit Sub
         ElseIf Len(strTekst) < 2 Then
             ' A single character is only lowercased, and the class rules below are skipped.
@@ -1205,25 +1205,25 @@ SledecePravilo:
             ' also appears in strNotSpace. Moving a test changes the class these characters get.
             If InStr(" ", strI) > 0 Then
                 ' Blanko
-                intJ = 0
+                intJ = TipSlova.Razmak
             ElseIf InStr(strReadable, LCase(strI)) > 0 Then
                 ' Slovo
-                intJ = 3
+                intJ = TipSlova.Slovo
             ElseIf InStr("-", strI) > 0 Then
-                intJ = 8
+                intJ = TipSlova.crtica
             ElseIf InStr(".", strI) > 0 Then
-                intJ = 5
+                intJ = TipSlova.Tacka
             ElseIf InStr(strNotSpace, strI) > 0 Then
-                intJ = 10
+                intJ = TipSlova.separator
             ElseIf InStr(strNoNumbers, strI) > 0 Then
                 ' Ostali znaci
-                intJ = 1
+                intJ = TipSlova.Interpunkcija
             ElseIf InStr("0", strI) > 0 Then
-                intJ = 4
+                intJ = TipSlova.Nula
             ElseIf IsNumeric(strI) Then
-                intJ = 2
+                intJ = TipSlova.Cifra
             Else
-                intJ = 9
+                intJ = TipSlova.Nepoznato
             End If
 
             arstrObrada(intI) = strI
@@ -1236,90 +1236,90 @@ SledecePravilo:
             bolGlas = False
             bolDvaGlasa = False
             Select Case sintPozicija(intI)
-                Case 3
+                Case TipSlova.Slovo
                     Select Case sintPozicija(intI + 1)
-                        Case 3
+                        Case TipSlova.Slovo
                             ' This is true only for a lowercase letter followed by an uppercase
                             ' one, which splits joined words: "wordCase" becomes "word case".
                             If InStr(arstrObrada(intI), LCase(arstrObrada(intI))) <> 0 _
                                         AndAlso InStr(arstrObrada(intI + 1), UCase(arstrObrada(intI + 1))) <> 0 Then
                                 bolSpace = True
-                                sintPozicija(intI) = 0
+                                sintPozicija(intI) = TipSlova.Razmak
                             End If
-                        Case 2, 4, 8
+                        Case TipSlova.Cifra, TipSlova.Nula, TipSlova.crtica
                             bolSpace = True
-                            sintPozicija(intI) = 0
+                            sintPozicija(intI) = TipSlova.Razmak
                         Case Else
                     End Select
 
                 ' A digit stays in its group before a blank or another digit. It gets a marker
                 ' before a period or punctuation, and a blank before anything else: "12ab" becomes
                 ' "12 ab".
-                Case 2, 4
+                Case TipSlova.Cifra, TipSlova.Nula
                     Select Case sintPozicija(intI + 1)
-                        Case 0, 2, 4
+                        Case TipSlova.Razmak, TipSlova.Cifra, TipSlova.Nula
                             ' Ostaju u istoj grupi.
-                        Case 5, 10
+                        Case TipSlova.Tacka, TipSlova.separator
                             bolGlas = True
                         Case Else
                             bolSpace = True
-                            sintPozicija(intI) = 0
+                            sintPozicija(intI) = TipSlova.Razmak
                     End Select
 
 
-                Case 5
+                Case TipSlova.Tacka
                     Select Case sintPozicija(intI - 1)
-                        Case 2, 3, 4
+                        Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             bolSpace01 = True
                             bolGlas = True
                         Case Else
                             arstrObrada(intI) = " "
-                            sintPozicija(intI) = 0
+                            sintPozicija(intI) = TipSlova.Razmak
                     End Select
 
-                Case 8
+                Case TipSlova.crtica
                     bolSpace = True
 
-                Case 10
+                Case TipSlova.separator
                     Select Case sintPozicija(intI - 1)
-                        Case 2, 3, 4
+                        Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             bolSpace01 = True
                             bolGlas = True
                         Case Else
                             arstrObrada(intI) = " "
-                            sintPozicija(intI) = 0
+                            sintPozicija(intI) = TipSlova.Razmak
                     End Select
 
-                Case 0
+                Case TipSlova.Razmak
                     ' Blanko
                     Select Case sintPozicija(intI + 1)
                         ' Repeated blanks collapse to one. The dropped blank takes the class of
                         ' the character before it, so later checks of intI - 1 still see that
                         ' letter or digit. Example: in "ab  ." both blanks are dropped carrying
                         ' class 3, so the period is treated as following a letter.
-                        Case 0
+                        Case TipSlova.Razmak
                             bolDvaGlasa = True
                             sintPozicija(intI) = sintPozicija(intI - 1)
 
-                        Case 5
+                        Case TipSlova.Tacka
                             Select Case sintPozicija(intI + 2)
-                                Case 0
+                                Case TipSlova.Razmak
                                     bolDvaGlasa = True
                                     sintPozicija(intI) = sintPozicija(intI - 1)
                             End Select
 
-                        Case 10
+                        Case TipSlova.separator
                             bolDvaGlasa = True
                             sintPozicija(intI) = sintPozicija(intI - 1)
 
                     End Select
-                Case 1
+                Case TipSlova.Interpunkcija
                     bolSpace01 = True
                     bolGlas = True
 
-                Case 9
+                Case TipSlova.Nepoznato
                     arstrObrada(intI) = " "
-                    sintPozicija(intI) = 0
+                    sintPozicija(intI) = TipSlova.Razmak
 
                 Case Else
             End Select
@@ -1549,26 +1549,26 @@ SledecePravilo:
             strI = Mid(strTekst, intI, 1)
             If InStr(" ", strI) > 0 Then
                 ' Set position on all blanco-chars
-                intJ = 0
+                intJ = TipSlova.Razmak
             ElseIf InStr(strReadable, LCase(strI)) > 0 Then
                 ' Slovo
-                intJ = 3
+                intJ = TipSlova.Slovo
             ElseIf InStr("-", strI) > 0 Then
-                intJ = 8
+                intJ = TipSlova.crtica
             ElseIf InStr(".", strI) > 0 Then
-                intJ = 5
+                intJ = TipSlova.Tacka
             ElseIf InStr(strNotSpace, strI) > 0 Then
-                intJ = 10
+                intJ = TipSlova.separator
             ElseIf InStr(strNoNumbers, strI) > 0 Then
                 ' Sve ostalo sto se ne cita
                 strI = " "
-                intJ = 0
+                intJ = TipSlova.Razmak
             ElseIf InStr("0", strI) > 0 Then
-                intJ = 4
+                intJ = TipSlova.Nula
             ElseIf IsNumeric(strI) Then
-                intJ = 2
+                intJ = TipSlova.Cifra
             Else
-                intJ = 9
+                intJ = TipSlova.Nepoznato
             End If
 
             arstrObrada(intI) = strI
@@ -1581,98 +1581,98 @@ SledecePravilo:
             bolGlas = False
             bolDvaGlasa = False
             Select Case sintPozicija(intI)
-                Case 3
+                Case TipSlova.Slovo
                     Select Case sintPozicija(intI + 1)
-                        Case 3
+                        Case TipSlova.Slovo
                             If InStr(arstrObrada(intI), LCase(arstrObrada(intI))) <> 0 _
                                         AndAlso InStr(arstrObrada(intI + 1), UCase(arstrObrada(intI + 1))) <> 0 Then
                                 bolSpace = True
-                                sintPozicija(intI) = 0
+                                sintPozicija(intI) = TipSlova.Razmak
                             End If
-                        Case 2, 4, 8
+                        Case TipSlova.Cifra, TipSlova.Nula, TipSlova.crtica
                             bolSpace = True
-                            sintPozicija(intI) = 0
+                            sintPozicija(intI) = TipSlova.Razmak
                         Case Else
                     End Select
 
-                Case 2, 4
+                Case TipSlova.Cifra, TipSlova.Nula
                     Select Case sintPozicija(intI + 1)
-                        Case 0, 2, 4
+                        Case TipSlova.Razmak, TipSlova.Cifra, TipSlova.Nula
                             ' Ostaju u istoj grupi.
-                        Case 5, 10
+                        Case TipSlova.Tacka, TipSlova.separator
                             bolGlas = True
                         Case Else
                             bolSpace = True
-                            sintPozicija(intI) = 0
+                            sintPozicija(intI) = TipSlova.Razmak
                     End Select
 
-                Case 5
+                Case TipSlova.Tacka
                     Select Case sintPozicija(intI - 1)
-                        Case 2, 3, 4
+                        Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             Select Case sintPozicija(intI + 1)
-                                Case 0
+                                Case TipSlova.Razmak
                                     bolSpace01 = True
                                     bolGlas = True
                                 Case Else
                                     ' Example: "3.5" becomes 3, the symbol 2 text, then 5.
-                                    arstrObrada(intI) = " " & Replace(garstrSimboli(2), "tsch", "č") & " "
-                                    sintPozicija(intI) = 0
+                                    arstrObrada(intI) = " " & Replace(garstrSimboli(simboli.MidwordPeriodText), "tsch", "č") & " "
+                                    sintPozicija(intI) = TipSlova.Razmak
                             End Select
                         Case Else
                             arstrObrada(intI) = " "
-                            sintPozicija(intI) = 0
+                            sintPozicija(intI) = TipSlova.Razmak
                     End Select
 
-                Case 8
+                Case TipSlova.crtica
                     Select Case sintPozicija(intI + 1)
-                        Case 2, 4
+                        Case TipSlova.Cifra, TipSlova.Nula
                             ' A hyphen directly before a digit, or before a period and then a
                             ' digit, is read as symbol 8.
-                            arstrObrada(intI) = garstrSimboli(8) & " "
-                        Case 5
+                            arstrObrada(intI) = garstrSimboli(simboli.NumericNegatorText) & " "
+                        Case TipSlova.Tacka
                             Select Case sintPozicija(intI + 2)
-                                Case 2, 4
-                                    arstrObrada(intI) = garstrSimboli(8) & " "
+                                Case TipSlova.Cifra, TipSlova.Nula
+                                    arstrObrada(intI) = garstrSimboli(simboli.NumericNegatorText) & " "
                             End Select
-                        Case 3
+                        Case TipSlova.Slovo
                             bolSpace = True
-                            sintPozicija(intI) = 0
+                            sintPozicija(intI) = TipSlova.Razmak
                     End Select
 
-                Case 10
+                Case TipSlova.separator
                     Select Case sintPozicija(intI - 1)
-                        Case 2, 3, 4
+                        Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             bolSpace01 = True
                             bolGlas = True
                         Case Else
                             arstrObrada(intI) = " "
-                            sintPozicija(intI) = 0
+                            sintPozicija(intI) = TipSlova.Razmak
                     End Select
 
-                Case 0
+                Case TipSlova.Razmak
                     Select Case sintPozicija(intI + 1)
-                        Case 0
+                        Case TipSlova.Razmak
                             bolDvaGlasa = True
                             sintPozicija(intI) = sintPozicija(intI - 1)
-                        Case 5
+                        Case TipSlova.Tacka
                             Select Case sintPozicija(intI + 2)
-                                Case 0
+                                Case TipSlova.Razmak
                                     bolDvaGlasa = True
                                     sintPozicija(intI) = sintPozicija(intI - 1)
                             End Select
-                        Case 10
+                        Case TipSlova.separator
                             bolDvaGlasa = True
                             sintPozicija(intI) = sintPozicija(intI - 1)
 
                     End Select
 
-                Case 1
+                Case TipSlova.Interpunkcija
                     bolSpace01 = True
                     bolGlas = True
 
-                Case 9
+                Case TipSlova.Nepoznato
                     arstrObrada(intI) = " "
-                    sintPozicija(intI) = 0
+                    sintPozicija(intI) = TipSlova.Razmak
 
                 Case Else
             End Select
@@ -2350,7 +2350,7 @@ SledecePravilo:
                         End If
                     End If
                 Case 57
-                    strText0 = strTaster & garstrSimboli(10)
+                    strText0 = strTaster & garstrSimboli(simboli.SpaceText)
                 Case 58, 69, 70
                     strImeTastera = ""
                 Case 71 To 83
