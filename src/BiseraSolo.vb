@@ -441,7 +441,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     ''' letter. It then rejoins the words using the flags from Recnik. The result ends with a space.
     ''' </summary>
     Private Sub RecUSlova(ByRef strTekst As String)
-        Dim arstrSamoglasnici As String
+        Dim strSamoglasnici As String
         Dim intDuzinaSamoglasnika As Short
         Dim strPrethodniSegment As String = ""
         Dim strTekuciSegment As String
@@ -457,8 +457,8 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim blnDaLiObradaSloga As Boolean
         Dim strNovaRec As String
         ' "r" counts as a vowel, so words such as "prst" are not spelled out.
-        arstrSamoglasnici = "aeiouröyáéíóú"
-        intDuzinaSamoglasnika = Len(arstrSamoglasnici)
+        strSamoglasnici = "aeiouröyáéíóú"
+        intDuzinaSamoglasnika = Len(strSamoglasnici)
 
         ' Syllable processing runs only when the dictionary option is also on and the word was not
         ' found in the dictionary.
@@ -491,7 +491,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             intPozicija = Len(strTekuciSegment)
             blnSamoglasnikJePronadjen = False
             For intIndexSegmenta = 1 To intDuzinaSamoglasnika
-                If InStr(strTekuciSegment, Mid(arstrSamoglasnici, intIndexSegmenta, 1)) > 0 Then
+                If InStr(strTekuciSegment, Mid(strSamoglasnici, intIndexSegmenta, 1)) > 0 Then
                     blnSamoglasnikJePronadjen = True
                     Exit For
                 End If
@@ -553,7 +553,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
         Dim strSlovo As String
         Dim strNoveSlova() As String
         Dim intPozicija1Slova As Short
-        Dim strSbuka As String
+        Dim strPolje As String
         strTempText = ""
         ReDim strNoveSlova(5)
         ' Two spaces on each side keep the five-character window inside the string at both ends.
@@ -576,16 +576,16 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             ' must follow that group's letter order.
             For intRedniBrojPravila = 1 To marintBrojPravila(intPozicija1Slova)
                 For intRedniBrojSlova = 1 To 5
-                    strSbuka = marudtSvaPravila1(intPozicija1Slova).arudtPravila(intRedniBrojPravila).arstrPravilo(intRedniBrojSlova)
+                    strPolje = marudtSvaPravila1(intPozicija1Slova).arudtPravila(intRedniBrojPravila).arstrPravilo(intRedniBrojSlova)
                     ' A field of 2 matches any character. Another number names a group whose
                     ' letters are allowed, and anything else lists the allowed characters
                     ' directly.
-                    If Val(strSbuka) = 2 Then
+                    If Val(strPolje) = 2 Then
                     Else
-                        If IsNumeric(strSbuka) Then
-                            strSbuka = marudtGrupa(Val(strSbuka)).strNiz
+                        If IsNumeric(strPolje) Then
+                            strPolje = marudtGrupa(Val(strPolje)).strNiz
                         End If
-                        If InStr(strSbuka, strNoveSlova(intRedniBrojSlova)) = 0 Then GoTo Nastavi
+                        If InStr(strPolje, strNoveSlova(intRedniBrojSlova)) = 0 Then GoTo Nastavi
                     End If
                 Next
                 strSlovo = marudtSvaPravila1(intPozicija1Slova).arudtPravila(intRedniBrojPravila).arstrPravilo(6)
@@ -936,12 +936,12 @@ DodajSlovo:
         Dim strSeparatori As String
         Dim strTempText As String
         strTempText = ""
-        Dim logPresecanje As String
+        Dim strSlova As String
         Dim strInterpunkcija As String
         If Not ReciZ1() Then
             strTekst = "ID programa za registraciju je " + gstrIdeja2
         End If
-        logPresecanje = marudtGrupa(1).strNiz
+        strSlova = marudtGrupa(1).strNiz
         strInterpunkcija = ".,:-`=[];'/~!@#$%^&*()_+{}<>?""" '- krov je u pitanju
         strSeparatori = ".,?!:;" & Chr(EM_SCROLLCARET)
         ' Repeats are capped first, so a run such as "?????" reaches the classifier as at most
@@ -973,7 +973,7 @@ DodajSlovo:
             ' order, so "." and "-" never reach the punctuation list.
             If InStr(" ", strSlovo) > 0 Then
                 intKodSlova = TipSlova.Razmak
-            ElseIf InStr(logPresecanje, LCase(strSlovo)) > 0 Then
+            ElseIf InStr(strSlova, LCase(strSlovo)) > 0 Then
                 intKodSlova = TipSlova.Slovo
             ElseIf InStr("-", strSlovo) > 0 Then
                 intKodSlova = TipSlova.crtica
@@ -1199,11 +1199,11 @@ DodajSlovo:
         Dim strSlovo As String
         Dim strSeparatori As String
         Dim strTempText As String
-        Dim logPresecanje As String
+        Dim strSlova As String
         Dim strInterpunkcija As String
 
         strTempText = ""
-        logPresecanje = marudtGrupa(1).strNiz
+        strSlova = marudtGrupa(1).strNiz
         strInterpunkcija = ".,:-`=[];'/~!@#$%^&*()_+{}<>?""" '- krov je u pitanju
         strSeparatori = ".,?!:;"
         UkloniPonavljanja(strTekst)
@@ -1216,7 +1216,7 @@ DodajSlovo:
             strSlovo = Mid(strTekst, intPozicija, 1)
             If InStr(" ", strSlovo) > 0 Then
                 intKodSlova = TipSlova.Razmak
-            ElseIf InStr(logPresecanje, LCase(strSlovo)) > 0 Then
+            ElseIf InStr(strSlova, LCase(strSlovo)) > 0 Then
                 intKodSlova = TipSlova.Slovo
             ElseIf InStr("-", strSlovo) > 0 Then
                 intKodSlova = TipSlova.crtica
@@ -1985,85 +1985,85 @@ DodajSlovo:
     ''' numbers, 17 symbols, 7 dictionary. Paths after the failing one stay empty.
     ''' </summary>
     Private Sub InicijalizacijaBiseraSolo(ByVal strGovornik As String)
-        Dim strXoo As String
+        Dim strPut As String
         Dim strFajl As String
         Dim strOvaVerzija As String
         ' When "language defaults" exists, EnkriptujTekstove runs before any file is checked.
         If My.Computer.FileSystem.DirectoryExists(App_Path() & "\language defaults") Then
             EnkriptujTekstove()
         End If
-        strXoo = App_Path() & "\language settings\settings.ini"
-        strOvaVerzija = IniProcitajString(strXoo, "Solo", "version")
-        strXoo = App_Path() & "\language settings"
-        If Not My.Computer.FileSystem.DirectoryExists(strXoo) Then
+        strPut = App_Path() & "\language settings\settings.ini"
+        strOvaVerzija = IniProcitajString(strPut, "Solo", "version")
+        strPut = App_Path() & "\language settings"
+        If Not My.Computer.FileSystem.DirectoryExists(strPut) Then
             gintError = 1
             GoTo IzadjiIzStatika
         End If
-        mstrLSPut = strXoo
+        mstrLSPut = strPut
         ' The version under [Solo] in settings.ini picks the folder holding languages.ini.
-        strXoo = App_Path() & "\language settings\Solo\" & strOvaVerzija & "\languages.ini"
-        If Not My.Computer.FileSystem.FileExists(strXoo) Then
+        strPut = App_Path() & "\language settings\Solo\" & strOvaVerzija & "\languages.ini"
+        If Not My.Computer.FileSystem.FileExists(strPut) Then
             gintError = 2
             GoTo IzadjiIzStatika
         End If
-        mstrGlasSettings = strXoo
-        strXoo = mstrLSPut & "\languages\" & strGovornik & "\settings.ini"
-        If Not My.Computer.FileSystem.FileExists(strXoo) Then
+        mstrGlasSettings = strPut
+        strPut = mstrLSPut & "\languages\" & strGovornik & "\settings.ini"
+        If Not My.Computer.FileSystem.FileExists(strPut) Then
             gintError = 5
             GoTo IzadjiIzStatika
         End If
-        mstrGovornikSettings = strXoo
-        strXoo = mstrLSPut & "\languages\" & strGovornik & "\rules.dat"
-        If Not My.Computer.FileSystem.FileExists(strXoo) Then
+        mstrGovornikSettings = strPut
+        strPut = mstrLSPut & "\languages\" & strGovornik & "\rules.dat"
+        If Not My.Computer.FileSystem.FileExists(strPut) Then
             gintError = 6
             GoTo IzadjiIzStatika
         End If
-        mstrRulesPut = strXoo
-        strXoo = mstrLSPut & "\languages\" & strGovornik & "\filters.dat"
-        If Not My.Computer.FileSystem.FileExists(strXoo) Then
+        mstrRulesPut = strPut
+        strPut = mstrLSPut & "\languages\" & strGovornik & "\filters.dat"
+        If Not My.Computer.FileSystem.FileExists(strPut) Then
             gintError = 3
             GoTo IzadjiIzStatika
         End If
-        mstrFiltersPut = strXoo
-        strXoo = mstrLSPut & "\languages\" & strGovornik & "\keyboards.dat"
-        If Not My.Computer.FileSystem.FileExists(strXoo) Then
+        mstrFiltersPut = strPut
+        strPut = mstrLSPut & "\languages\" & strGovornik & "\keyboards.dat"
+        If Not My.Computer.FileSystem.FileExists(strPut) Then
             gintError = 4
             GoTo IzadjiIzStatika
         End If
-        mstrKeyboardsPut = strXoo
-        strXoo = mstrLSPut & "\languages\" & strGovornik & "\groups.dat"
-        If Not My.Computer.FileSystem.FileExists(strXoo) Then
+        mstrKeyboardsPut = strPut
+        strPut = mstrLSPut & "\languages\" & strGovornik & "\groups.dat"
+        If Not My.Computer.FileSystem.FileExists(strPut) Then
             gintError = 14
             GoTo IzadjiIzStatika
         End If
-        mstrGroupsPut = strXoo
-        strXoo = mstrLSPut & "\languages\" & strGovornik & "\replaces.dat"
-        If Not My.Computer.FileSystem.FileExists(strXoo) Then
+        mstrGroupsPut = strPut
+        strPut = mstrLSPut & "\languages\" & strGovornik & "\replaces.dat"
+        If Not My.Computer.FileSystem.FileExists(strPut) Then
             gintError = 15
             GoTo IzadjiIzStatika
         End If
-        mstrReplacePut = strXoo
-        strXoo = mstrLSPut & "\languages\" & strGovornik & "\numbers.ini"
-        If Not My.Computer.FileSystem.FileExists(strXoo) Then
+        mstrReplacePut = strPut
+        strPut = mstrLSPut & "\languages\" & strGovornik & "\numbers.ini"
+        If Not My.Computer.FileSystem.FileExists(strPut) Then
             gintError = 16
             GoTo IzadjiIzStatika
         End If
-        mstrNumbersPut = strXoo
-        strXoo = mstrLSPut & "\languages\" & strGovornik & "\symbols.ini"
-        If Not My.Computer.FileSystem.FileExists(strXoo) Then
+        mstrNumbersPut = strPut
+        strPut = mstrLSPut & "\languages\" & strGovornik & "\symbols.ini"
+        If Not My.Computer.FileSystem.FileExists(strPut) Then
             gintError = 17
             GoTo IzadjiIzStatika
         End If
-        mstrSymbolsPut = strXoo
+        mstrSymbolsPut = strPut
         ' The dictionary folder comes from "dictfile" rather than the speaker name, so several
         ' speakers can share one dictionary.
         strFajl = IniProcitajString(mstrGovornikSettings, "basics", "dictfile")
-        strXoo = mstrLSPut & "\languages\" & strFajl & "\dictionary.dat"
-        If Not My.Computer.FileSystem.FileExists(strXoo) Then
+        strPut = mstrLSPut & "\languages\" & strFajl & "\dictionary.dat"
+        If Not My.Computer.FileSystem.FileExists(strPut) Then
             gintError = 7
             GoTo IzadjiIzStatika
         End If
-        mstrDictPath = strXoo
+        mstrDictPath = strPut
         gintSpelling = Val(IniProcitajString(mstrGlasSettings, "settings", "spelling"))
 IzadjiIzStatika:
     End Sub

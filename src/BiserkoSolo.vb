@@ -612,15 +612,15 @@ Imports Microsoft.VisualBasic.Compatibility
 
         Dim arstrRec() As String
         Dim arintRec() As Short
-        Dim bolGasZarez As Boolean
-        Dim bolLen0 As Boolean
-        Dim bolKraj As Boolean
+        Dim bolObradaSloga As Boolean
+        Dim bolRecnik As Boolean
+        Dim bolSamoglasnik As Boolean
         Dim intUB As Short
         Dim strNovaRec As String
         Dim strRec As String
         Dim strI As String
-        Dim strGasovi As String
-        Dim intBrojGasova As Short
+        Dim strSamoglasnici As String
+        Dim intBrojSamoglasnika As Short
         Dim intBrojSlova As Short
         Dim intI As Short
         Dim intJ As Short
@@ -631,19 +631,19 @@ Imports Microsoft.VisualBasic.Compatibility
 
         ' Vowels that make a word pronounceable. The letter r is listed so that words whose only
         ' syllable nucleus is r are not spelled out.
-        strGasovi = "aeiouröyáéíóú"
-        intBrojGasova = Len(strGasovi)
+        strSamoglasnici = "aeiouröyáéíóú"
+        intBrojSamoglasnika = Len(strSamoglasnici)
 
         'Obrada na bazi recnika
         If Val(GetFisOpcija("dictionary")) = 1 Then
 
-            bolLen0 = True
+            bolRecnik = True
         End If
 
         'Obrada po slogovima
         If Val(GetFisOpcija("Syllable processing")) = 1 Then
 
-            bolGasZarez = True
+            bolObradaSloga = True
         End If
 
         ' The padding makes Split return empty first and last elements. Example: " a b " splits
@@ -660,11 +660,11 @@ Imports Microsoft.VisualBasic.Compatibility
 
             ' Dictionary flags are kept for each word. Syllable splitting runs only for words the
             ' dictionary did not match.
-            If bolLen0 Then
+            If bolRecnik Then
                 intK = Recnik(strRec)
                 arintRec(intI) = intK
                 If intK = 0 Then
-                    If bolGasZarez Then
+                    If bolObradaSloga Then
                         GlobalnaObradaReci(strRec)
                     End If
 
@@ -672,16 +672,16 @@ Imports Microsoft.VisualBasic.Compatibility
             End If
 
             intBrojSlova = Len(strRec)
-            bolKraj = False
-            For intJ = 1 To intBrojGasova
-                If InStr(strRec, Mid(strGasovi, intJ, 1)) > 0 Then
-                    bolKraj = True
+            bolSamoglasnik = False
+            For intJ = 1 To intBrojSamoglasnika
+                If InStr(strRec, Mid(strSamoglasnici, intJ, 1)) > 0 Then
+                    bolSamoglasnik = True
                     Exit For
                 End If
             Next intJ
 
             ' Реч без самогласника се изговара слово по слово
-            If Not (bolKraj) Then
+            If Not (bolSamoglasnik) Then
                 strI = ""
                 For intJ = 1 To intBrojSlova
                     strI = strI & Mid(strRec, intJ, 1) & " "
@@ -1927,7 +1927,7 @@ SledecePravilo:
 
     Private Sub J02ProcitajTastature()
         Dim strTekst As String
-        Dim strFree As String
+        Dim strLinija As String
         Dim arstrTekst() As String
         Dim arstrTastatura() As String
         Dim intUB As Short
@@ -1947,8 +1947,8 @@ SledecePravilo:
         mint1BrojTastatura = intUB
         If mint1BrojTastatura > 0 Then ReDim marudtTastature1(mint1BrojTastatura)
         For intI = 1 To mint1BrojTastatura
-            strFree = arstrTekst(intI)
-            arstrTastatura = Split(strFree, strShift)
+            strLinija = arstrTekst(intI)
+            arstrTastatura = Split(strLinija, strShift)
 
             With marudtTastature1(intI)
 
@@ -2223,7 +2223,7 @@ SledecePravilo:
 
         Dim strBezShifta As String
         Dim strSaShiftom As String
-        Dim strXketOSTA As String
+        Dim strZavrsetak As String
 
         strText0 = ""
         strTaster = ""
@@ -2313,7 +2313,7 @@ SledecePravilo:
                 ' symbol key and only Shift decides. Otherwise Caps Lock XOR Shift picks the case.
                 ' vbCr follows a character chosen with that XOR true; vbLf follows all others.
                 If UCase(strBezShifta) <> strSaShiftom Then
-                    strXketOSTA = vbLf
+                    strZavrsetak = vbLf
 
                     If bolSHIFT Then
                         strText0 = strSaShiftom
@@ -2323,12 +2323,12 @@ SledecePravilo:
                     End If
                 ElseIf (bolCapsLock Xor bolSHIFT) Then
                     strText0 = strSaShiftom
-                    strXketOSTA = vbCr
+                    strZavrsetak = vbCr
                 Else
                     strText0 = strBezShifta
-                    strXketOSTA = vbLf
+                    strZavrsetak = vbLf
                 End If
-                strText0 &= strXketOSTA
+                strText0 &= strZavrsetak
             End If
 
             If strText0 <> "" Then
@@ -2406,28 +2406,28 @@ SledecePravilo:
 
     Private Function TastaturaBroj(ByRef strIme As String) As Integer
         Dim strTekst As String
-        Dim intBreno As Integer
+        Dim intIDTastature As Integer
 
         strTekst = LCase(strIme)
         ' These are substring tests on the lowercased name, checked in this order, and a name that
         ' matches none gets &H409. The result must equal an ID in keyboards.dat, or ImeTastera
         ' falls back to layout 1.
         If InStr(strTekst, "latin") > 0 Or InStr(strTekst, "croatian") > 0 Or InStr(strTekst, "hrvat") > 0 Or InStr(strTekst, "slovenian") > 0 Then
-            intBreno = &H81A   ' Srpski (latinica)
+            intIDTastature = &H81A   ' Srpski (latinica)
         ElseIf InStr(strTekst, "ril") > 0 Then
-            intBreno = &HC1A   ' Srpski (ćirilica)
+            intIDTastature = &HC1A   ' Srpski (ćirilica)
         Else
 
             If InStr(strTekst, "fyro") > 0 Then
-                intBreno = &H42F   ' Makedonski
+                intIDTastature = &H42F   ' Makedonski
             Else
-                intBreno = &H409    ' Engleski (SAD)
+                intIDTastature = &H409    ' Engleski (SAD)
             End If
 
 
         End If
 
-        TastaturaBroj = intBreno
+        TastaturaBroj = intIDTastature
     End Function
 
 #End Region

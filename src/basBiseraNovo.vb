@@ -49,7 +49,7 @@ Module basBiseraNovo
     Public Function ObradaZvukom(ByRef strTekst As String, ByRef intNacin As Short) As Boolean
         'kada se pritisne taster, ova funkcija omogucava zvucnu obradu za istaknuta slova.
 
-        Dim strKeyboardZooDatafile As String
+        Dim strKeyboardDatafile As String
         Dim strDir, strTemp, strCurrLetter, strFile As String
 
         If gintSpelling <> 1 Then
@@ -71,7 +71,7 @@ Module basBiseraNovo
         End If
 
         strDir = App_Path() & "\language settings\sounds\keyboard"
-        strKeyboardZooDatafile = App_Path() & "\language settings\sounds\keyboard\keyboard.dat"
+        strKeyboardDatafile = App_Path() & "\language settings\sounds\keyboard\keyboard.dat"
 
         strFile = strDir & "\" & VB6.Format(intNacin)
 
@@ -80,7 +80,7 @@ Module basBiseraNovo
 
         ' The key is looked up after conversion and lowercasing, so keys in keyboard.dat must be
         ' lowercase.
-        strTemp = VrednostZaKljuc(strKeyboardZooDatafile, strCurrLetter)
+        strTemp = VrednostZaKljuc(strKeyboardDatafile, strCurrLetter)
 
         If strTemp = "" Then
             ObradaZvukom = False
