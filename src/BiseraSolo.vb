@@ -927,8 +927,8 @@ DodajSlovo:
         Dim intKod() As Short
         Dim intKodSlova As Short
         Dim blnLevBeli As Boolean
-        Dim blnDesniBeli As Boolean
-        Dim blnSpace As Boolean
+        Dim blnDesniNavodnik As Boolean
+        Dim blnPreskoci As Boolean
         Dim blnLevNavodnik As Boolean
         Dim intDuzina As Short
         Dim intPozicija As Short
@@ -996,8 +996,8 @@ DodajSlovo:
         For intPozicija = 3 To intDuzina - 2
             blnLevBeli = False
             blnLevNavodnik = False
-            blnDesniBeli = False
-            blnSpace = False
+            blnDesniNavodnik = False
+            blnPreskoci = False
             Select Case intKod(intPozicija)
                 Case TipSlova.Slovo 'LSlovo
                     Select Case intKod(intPozicija + 1)
@@ -1022,7 +1022,7 @@ DodajSlovo:
                         ' Followed by anything but a digit, zero or space, it gets a space.
                         Case TipSlova.Cifra, TipSlova.Nula, TipSlova.Razmak
                         Case TipSlova.Tacka, TipSlova.separator
-                            blnDesniBeli = True
+                            blnDesniNavodnik = True
                         Case Else
                             blnLevBeli = True
                             intKod(intPozicija) = TipSlova.Razmak
@@ -1034,7 +1034,7 @@ DodajSlovo:
                         Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             'uzima se za tacku u brojevima ali i za kraj recenice
                             blnLevNavodnik = True
-                            blnDesniBeli = True
+                            blnDesniNavodnik = True
                         Case Else
                             strNovoSlovo(intPozicija) = " "
                             intKod(intPozicija) = TipSlova.Razmak
@@ -1046,7 +1046,7 @@ DodajSlovo:
                         Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             'uzima se za tacku u brojevima ali i za kraj recenice
                             blnLevNavodnik = True
-                            blnDesniBeli = True
+                            blnDesniNavodnik = True
                         Case Else
                             strNovoSlovo(intPozicija) = " "
                             intKod(intPozicija) = TipSlova.Razmak
@@ -1057,31 +1057,31 @@ DodajSlovo:
                 Case TipSlova.Razmak
                     Select Case intKod(intPozicija + 1)
                         Case TipSlova.Razmak
-                            blnSpace = True
+                            blnPreskoci = True
                             intKod(intPozicija) = intKod(intPozicija - 1)
                         Case TipSlova.Tacka
                             Select Case intKod(intPozicija + 2)
                                 Case TipSlova.Razmak
-                                    blnSpace = True
+                                    blnPreskoci = True
                                     intKod(intPozicija) = intKod(intPozicija - 1)
                             End Select
                         Case TipSlova.separator
-                            blnSpace = True
+                            blnPreskoci = True
                             intKod(intPozicija) = intKod(intPozicija - 1)
                     End Select
                 ' Other punctuation is kept and wrapped in " ' " markers.
                 Case TipSlova.Interpunkcija
                     blnLevNavodnik = True
-                    blnDesniBeli = True
+                    blnDesniNavodnik = True
                 ' Characters outside all lists become spaces.
                 Case TipSlova.Nepoznato
                     strNovoSlovo(intPozicija) = " "
                     intKod(intPozicija) = TipSlova.Razmak
             End Select
             If blnLevNavodnik Then strTempText = strTempText & " ' "
-            If Not blnSpace Then strTempText = strTempText & strNovoSlovo(intPozicija)
+            If Not blnPreskoci Then strTempText = strTempText & strNovoSlovo(intPozicija)
             If blnLevBeli Then strTempText = strTempText & " "
-            If blnDesniBeli Then strTempText = strTempText & " ' "
+            If blnDesniNavodnik Then strTempText = strTempText & " ' "
         Next
         strTempText = LCase(strTempText)
         strTekst = strTempText
@@ -1191,8 +1191,8 @@ DodajSlovo:
         Dim intKod() As Short
         Dim intKodSlova As Short
         Dim blnLevBeli As Boolean
-        Dim blnDesniBeli As Boolean
-        Dim blnSpace As Boolean
+        Dim blnDesniNavodnik As Boolean
+        Dim blnPreskoci As Boolean
         Dim blnLevNavodnik As Boolean
         Dim intDuzina As Short
         Dim intPozicija As Short
@@ -1240,8 +1240,8 @@ DodajSlovo:
         For intPozicija = 3 To intDuzina - 2
             blnLevBeli = False
             blnLevNavodnik = False
-            blnDesniBeli = False
-            blnSpace = False
+            blnDesniNavodnik = False
+            blnPreskoci = False
             Select Case intKod(intPozicija)
                 Case TipSlova.Slovo 'LSlovo
                     Select Case intKod(intPozicija + 1)
@@ -1260,7 +1260,7 @@ DodajSlovo:
                     Select Case intKod(intPozicija + 1)
                         Case TipSlova.Cifra, TipSlova.Nula, TipSlova.Razmak
                         Case TipSlova.Tacka, TipSlova.separator
-                            blnDesniBeli = True
+                            blnDesniNavodnik = True
                         Case Else
                             blnLevBeli = True
                             intKod(intPozicija) = TipSlova.Razmak
@@ -1271,7 +1271,7 @@ DodajSlovo:
                             Select Case intKod(intPozicija + 1)
                                 Case TipSlova.Razmak
                                     blnLevNavodnik = True
-                                    blnDesniBeli = True
+                                    blnDesniNavodnik = True
                                 Case Else
                                     strNovoSlovo(intPozicija) = " " & Replace(garstrSimboli(simboli.MidwordPeriodText), "tsch", "č") & " "
                                     intKod(intPozicija) = TipSlova.Razmak '1 -gov ostalo, prekida slogove
@@ -1298,7 +1298,7 @@ DodajSlovo:
                         Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             'uzima se za tacku u brojevima ali i za kraj recenice
                             blnLevNavodnik = True
-                            blnDesniBeli = True
+                            blnDesniNavodnik = True
                         Case Else
                             strNovoSlovo(intPozicija) = " "
                             intKod(intPozicija) = TipSlova.Razmak
@@ -1306,29 +1306,29 @@ DodajSlovo:
                 Case TipSlova.Razmak
                     Select Case intKod(intPozicija + 1)
                         Case TipSlova.Razmak
-                            blnSpace = True
+                            blnPreskoci = True
                             intKod(intPozicija) = intKod(intPozicija - 1)
                         Case TipSlova.Tacka
                             Select Case intKod(intPozicija + 2)
                                 Case TipSlova.Razmak
-                                    blnSpace = True
+                                    blnPreskoci = True
                                     intKod(intPozicija) = intKod(intPozicija - 1)
                             End Select
                         Case TipSlova.separator
-                            blnSpace = True
+                            blnPreskoci = True
                             intKod(intPozicija) = intKod(intPozicija - 1)
                     End Select
                 Case TipSlova.Interpunkcija
                     blnLevNavodnik = True
-                    blnDesniBeli = True
+                    blnDesniNavodnik = True
                 Case TipSlova.Nepoznato
                     strNovoSlovo(intPozicija) = " "
                     intKod(intPozicija) = TipSlova.Razmak
             End Select
             If blnLevNavodnik Then strTempText = strTempText & " ' "
-            If Not blnSpace Then strTempText = strTempText & strNovoSlovo(intPozicija)
+            If Not blnPreskoci Then strTempText = strTempText & strNovoSlovo(intPozicija)
             If blnLevBeli Then strTempText = strTempText & " "
-            If blnDesniBeli Then strTempText = strTempText & " ' "
+            If blnDesniNavodnik Then strTempText = strTempText & " ' "
         Next
         strTempText = LCase(strTempText)
         strTekst = strTempText

@@ -1144,9 +1144,9 @@ SledecePravilo:
         Dim sintPozicija() As Short
         Dim arstrObrada() As String
         Dim bolSpace As Boolean
-        Dim bolSpace01 As Boolean
-        Dim bolGlas As Boolean
-        Dim bolDvaGlasa As Boolean
+        Dim bolLevNavodnik As Boolean
+        Dim bolDesniNavodnik As Boolean
+        Dim bolPreskoci As Boolean
         Dim intLUK, intJ, intI As Short
         Dim strReadable, strNoNumbers As String
         Dim strI, strNotSpace As String
@@ -1232,9 +1232,9 @@ SledecePravilo:
 
         For intI = 3 To intLUK - 2
             bolSpace = False
-            bolSpace01 = False
-            bolGlas = False
-            bolDvaGlasa = False
+            bolLevNavodnik = False
+            bolDesniNavodnik = False
+            bolPreskoci = False
             Select Case sintPozicija(intI)
                 Case TipSlova.Slovo
                     Select Case sintPozicija(intI + 1)
@@ -1260,7 +1260,7 @@ SledecePravilo:
                         Case TipSlova.Razmak, TipSlova.Cifra, TipSlova.Nula
                             ' Ostaju u istoj grupi.
                         Case TipSlova.Tacka, TipSlova.separator
-                            bolGlas = True
+                            bolDesniNavodnik = True
                         Case Else
                             bolSpace = True
                             sintPozicija(intI) = TipSlova.Razmak
@@ -1270,8 +1270,8 @@ SledecePravilo:
                 Case TipSlova.Tacka
                     Select Case sintPozicija(intI - 1)
                         Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
-                            bolSpace01 = True
-                            bolGlas = True
+                            bolLevNavodnik = True
+                            bolDesniNavodnik = True
                         Case Else
                             arstrObrada(intI) = " "
                             sintPozicija(intI) = TipSlova.Razmak
@@ -1283,8 +1283,8 @@ SledecePravilo:
                 Case TipSlova.separator
                     Select Case sintPozicija(intI - 1)
                         Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
-                            bolSpace01 = True
-                            bolGlas = True
+                            bolLevNavodnik = True
+                            bolDesniNavodnik = True
                         Case Else
                             arstrObrada(intI) = " "
                             sintPozicija(intI) = TipSlova.Razmak
@@ -1298,24 +1298,24 @@ SledecePravilo:
                         ' letter or digit. Example: in "ab  ." both blanks are dropped carrying
                         ' class 3, so the period is treated as following a letter.
                         Case TipSlova.Razmak
-                            bolDvaGlasa = True
+                            bolPreskoci = True
                             sintPozicija(intI) = sintPozicija(intI - 1)
 
                         Case TipSlova.Tacka
                             Select Case sintPozicija(intI + 2)
                                 Case TipSlova.Razmak
-                                    bolDvaGlasa = True
+                                    bolPreskoci = True
                                     sintPozicija(intI) = sintPozicija(intI - 1)
                             End Select
 
                         Case TipSlova.separator
-                            bolDvaGlasa = True
+                            bolPreskoci = True
                             sintPozicija(intI) = sintPozicija(intI - 1)
 
                     End Select
                 Case TipSlova.Interpunkcija
-                    bolSpace01 = True
-                    bolGlas = True
+                    bolLevNavodnik = True
+                    bolDesniNavodnik = True
 
                 Case TipSlova.Nepoznato
                     arstrObrada(intI) = " "
@@ -1326,14 +1326,14 @@ SledecePravilo:
 
             ' The " ' " markers keep punctuation as a separate token through the later steps.
             ' Interpunkcija removes them.
-            If bolSpace01 Then strText1 &= " ' "
+            If bolLevNavodnik Then strText1 &= " ' "
 
 
-            If Not (bolDvaGlasa) Then strText1 &= arstrObrada(intI)
+            If Not (bolPreskoci) Then strText1 &= arstrObrada(intI)
 
             If bolSpace Then strText1 &= " "
 
-            If bolGlas Then strText1 &= " ' "
+            If bolDesniNavodnik Then strText1 &= " ' "
 
         Next intI
         strText1 = LCase(strText1)
@@ -1515,9 +1515,9 @@ SledecePravilo:
         Dim sintPozicija() As Short
         Dim arstrObrada() As String
         Dim bolSpace As Boolean
-        Dim bolSpace01 As Boolean
-        Dim bolGlas As Boolean
-        Dim bolDvaGlasa As Boolean
+        Dim bolLevNavodnik As Boolean
+        Dim bolDesniNavodnik As Boolean
+        Dim bolPreskoci As Boolean
         Dim intLUK As Short
         Dim intJ As Short
         Dim intI As Short
@@ -1577,9 +1577,9 @@ SledecePravilo:
 
         For intI = 3 To intLUK - 2
             bolSpace = False
-            bolSpace01 = False
-            bolGlas = False
-            bolDvaGlasa = False
+            bolLevNavodnik = False
+            bolDesniNavodnik = False
+            bolPreskoci = False
             Select Case sintPozicija(intI)
                 Case TipSlova.Slovo
                     Select Case sintPozicija(intI + 1)
@@ -1600,7 +1600,7 @@ SledecePravilo:
                         Case TipSlova.Razmak, TipSlova.Cifra, TipSlova.Nula
                             ' Ostaju u istoj grupi.
                         Case TipSlova.Tacka, TipSlova.separator
-                            bolGlas = True
+                            bolDesniNavodnik = True
                         Case Else
                             bolSpace = True
                             sintPozicija(intI) = TipSlova.Razmak
@@ -1611,8 +1611,8 @@ SledecePravilo:
                         Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
                             Select Case sintPozicija(intI + 1)
                                 Case TipSlova.Razmak
-                                    bolSpace01 = True
-                                    bolGlas = True
+                                    bolLevNavodnik = True
+                                    bolDesniNavodnik = True
                                 Case Else
                                     ' Example: "3.5" becomes 3, the symbol 2 text, then 5.
                                     arstrObrada(intI) = " " & Replace(garstrSimboli(simboli.MidwordPeriodText), "tsch", "č") & " "
@@ -1642,8 +1642,8 @@ SledecePravilo:
                 Case TipSlova.separator
                     Select Case sintPozicija(intI - 1)
                         Case TipSlova.Cifra, TipSlova.Slovo, TipSlova.Nula
-                            bolSpace01 = True
-                            bolGlas = True
+                            bolLevNavodnik = True
+                            bolDesniNavodnik = True
                         Case Else
                             arstrObrada(intI) = " "
                             sintPozicija(intI) = TipSlova.Razmak
@@ -1652,23 +1652,23 @@ SledecePravilo:
                 Case TipSlova.Razmak
                     Select Case sintPozicija(intI + 1)
                         Case TipSlova.Razmak
-                            bolDvaGlasa = True
+                            bolPreskoci = True
                             sintPozicija(intI) = sintPozicija(intI - 1)
                         Case TipSlova.Tacka
                             Select Case sintPozicija(intI + 2)
                                 Case TipSlova.Razmak
-                                    bolDvaGlasa = True
+                                    bolPreskoci = True
                                     sintPozicija(intI) = sintPozicija(intI - 1)
                             End Select
                         Case TipSlova.separator
-                            bolDvaGlasa = True
+                            bolPreskoci = True
                             sintPozicija(intI) = sintPozicija(intI - 1)
 
                     End Select
 
                 Case TipSlova.Interpunkcija
-                    bolSpace01 = True
-                    bolGlas = True
+                    bolLevNavodnik = True
+                    bolDesniNavodnik = True
 
                 Case TipSlova.Nepoznato
                     arstrObrada(intI) = " "
@@ -1677,13 +1677,13 @@ SledecePravilo:
                 Case Else
             End Select
 
-            If bolSpace01 Then strText1 &= " ' "
+            If bolLevNavodnik Then strText1 &= " ' "
 
-            If Not (bolDvaGlasa) Then strText1 &= arstrObrada(intI)
+            If Not (bolPreskoci) Then strText1 &= arstrObrada(intI)
 
             If bolSpace Then strText1 &= " "
 
-            If bolGlas Then strText1 &= " ' "
+            If bolDesniNavodnik Then strText1 &= " ' "
 
         Next intI
         strText1 = LCase(strText1)
