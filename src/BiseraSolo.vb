@@ -1486,7 +1486,7 @@ DodajSlovo:
         strTemp = mstrGlasSettings
         strVerzijaJezika = "numbers" & IniProcitajString(strTemp, "settings", "glaslanguage")
         strTemp = mstrNumbersPut
-        ReDim mudtBrojdef.arudtSveDesetice(7)
+        ReDim mudtBrojdef.arudtSveDesetice(mintBrojDesetica)
         For i = Broj.Cifre To Broj.Milijarde
             ReDim mudtBrojdef.arudtSveDesetice(i).arstrDefinicije(9)
         Next
@@ -1803,11 +1803,10 @@ DodajSlovo:
         blnNumlockTaster = (dblTaster And &H40000000) > 0 'ali to hvata samo ako je update
         blnScrollTaster = (dblTaster And &H40000000) > 0 'ali to hvata samo ako je update
         blnCapsLockTaster = (dblTaster And &H40000000) > 0 'ali to hvata samo ako je update
-        ' The low bit of GetKeyState is the toggle state; 20, 144 and 145 are the Caps Lock, Num
-        ' Lock and Scroll Lock virtual keys.
-        blnCapsLock = GetKeyState(20) And 1 'caps lock
-        blnNumlock = GetKeyState(144) And 1 'num lock
-        blnScroll = GetKeyState(145) And 1 'scroll lock
+        ' The low bit of GetKeyState is the lock key's toggle state.
+        blnCapsLock = GetKeyState(Keys.CapsLock) And 1 'caps lock
+        blnNumlock = GetKeyState(Keys.NumLock) And 1 'num lock
+        blnScroll = GetKeyState(Keys.Scroll) And 1 'scroll lock
         intBrojTaste = CShort(CLng(dblTaster) And &HFF)
         If blnAlt Then
             strPodesavanja = strPodesavanja & "Alt "

@@ -866,7 +866,7 @@ SledecePravilo:
                         ' Table indices follow Broj: 1 units, 2 teens, 3 tens, 4 hundreds, 5
                         ' thousands, 6 millions, 7 billions. Entry 0 of the hundreds table is
                         ' prepended even when the hundreds digit is zero.
-                        strBroj = mudtBrojdef.arudtSveDesetice(4).arstrDefinicije(intDD)
+                        strBroj = mudtBrojdef.arudtSveDesetice(Broj.Stotine).arstrDefinicije(intDD)
                         Select Case intD
                             Case 0
                                 ' This is the group's rank from the right: 1 units, 2 thousands, 3
@@ -875,56 +875,56 @@ SledecePravilo:
                                     Case 1
                                         If intC > 0 Then
                                             If intDD = 0 Then
-                                                strBroj &= mudtBrojdef.arudtSveDesetice(1).arstrDefinicije(intC)
+                                                strBroj &= mudtBrojdef.arudtSveDesetice(Broj.Cifre).arstrDefinicije(intC)
                                             Else
-                                                strBroj &= " " & mudtBrojdef.arudtSveDesetice(1).arstrDefinicije(intC)
+                                                strBroj &= " " & mudtBrojdef.arudtSveDesetice(Broj.Cifre).arstrDefinicije(intC)
                                             End If
                                         End If
                                     Case 2
                                         If intDD > 0 Then strBroj &= " "
                                         ' The scale word is chosen by the units digit, so each
                                         ' scale table holds one form for each final digit.
-                                        strBroj &= mudtBrojdef.arudtSveDesetice(5).arstrDefinicije(intC)
+                                        strBroj &= mudtBrojdef.arudtSveDesetice(Broj.Hiljade).arstrDefinicije(intC)
                                     Case 3
                                         If intDD > 0 Then strBroj &= " "
-                                        strBroj &= mudtBrojdef.arudtSveDesetice(6).arstrDefinicije(intC)
+                                        strBroj &= mudtBrojdef.arudtSveDesetice(Broj.Milioni).arstrDefinicije(intC)
                                     Case 4
                                         If intDD > 0 Then strBroj &= " "
-                                        strBroj &= mudtBrojdef.arudtSveDesetice(7).arstrDefinicije(intC)
+                                        strBroj &= mudtBrojdef.arudtSveDesetice(Broj.Milijarde).arstrDefinicije(intC)
                                 End Select
 
                                 ' Друга десетица
                             Case 1
                                 If intDD > 0 Then
-                                    strBroj &= " " & mudtBrojdef.arudtSveDesetice(2).arstrDefinicije(intC)
+                                    strBroj &= " " & mudtBrojdef.arudtSveDesetice(Broj.DrugaDesetica).arstrDefinicije(intC)
                                 Else
-                                    strBroj &= mudtBrojdef.arudtSveDesetice(2).arstrDefinicije(intC)
+                                    strBroj &= mudtBrojdef.arudtSveDesetice(Broj.DrugaDesetica).arstrDefinicije(intC)
                                 End If
                                 Select Case intBrojSloga - intJ + 1
                                     Case 1
                                     Case 2
                                         ' In the teens, the scale word uses entry 0 of its table.
-                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(5).arstrDefinicije(0)
+                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(Broj.Hiljade).arstrDefinicije(0)
                                     Case 3
-                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(6).arstrDefinicije(0)
+                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(Broj.Milioni).arstrDefinicije(0)
                                     Case 4
-                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(7).arstrDefinicije(0)
+                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(Broj.Milijarde).arstrDefinicije(0)
                                 End Select
                             Case Else
                                 If intDD > 0 Then
-                                    strBroj &= " " & mudtBrojdef.arudtSveDesetice(3).arstrDefinicije(intD)
+                                    strBroj &= " " & mudtBrojdef.arudtSveDesetice(Broj.Desetice).arstrDefinicije(intD)
                                 Else
-                                    strBroj &= mudtBrojdef.arudtSveDesetice(3).arstrDefinicije(intD)
+                                    strBroj &= mudtBrojdef.arudtSveDesetice(Broj.Desetice).arstrDefinicije(intD)
                                 End If
                                 Select Case intBrojSloga - intJ + 1
                                     Case 1
-                                        If intC > 0 Then strBroj &= " " & mudtBrojdef.arudtSveDesetice(1).arstrDefinicije(intC)
+                                        If intC > 0 Then strBroj &= " " & mudtBrojdef.arudtSveDesetice(Broj.Cifre).arstrDefinicije(intC)
                                     Case 2
-                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(5).arstrDefinicije(intC)
+                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(Broj.Hiljade).arstrDefinicije(intC)
                                     Case 3
-                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(6).arstrDefinicije(intC)
+                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(Broj.Milioni).arstrDefinicije(intC)
                                     Case 4
-                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(7).arstrDefinicije(intC)
+                                        strBroj &= " " & mudtBrojdef.arudtSveDesetice(Broj.Milijarde).arstrDefinicije(intC)
                                 End Select
                         End Select
 
@@ -943,9 +943,9 @@ SledecePravilo:
                         intC = Val(Mid(strRec, intJ, 1))
 
                         If intJ > 1 Then
-                            strRecUK &= " " & mudtBrojdef.arudtSveDesetice(1).arstrDefinicije(intC)
+                            strRecUK &= " " & mudtBrojdef.arudtSveDesetice(Broj.Cifre).arstrDefinicije(intC)
                         Else
-                            strRecUK &= mudtBrojdef.arudtSveDesetice(1).arstrDefinicije(intC)
+                            strRecUK &= mudtBrojdef.arudtSveDesetice(Broj.Cifre).arstrDefinicije(intC)
                         End If
 
                     Next intJ
@@ -1904,13 +1904,13 @@ SledecePravilo:
         strKljuc = "numbers" & strJezik
 
         ' Формирање структуре за уписивање броја
-        ReDim mudtBrojdef.arudtSveDesetice(7)
+        ReDim mudtBrojdef.arudtSveDesetice(mintBrojDesetica)
         ' Seven tables of ten entries each, indexed as in Broj.
-        For intJ = 1 To 7
+        For intJ = Broj.Cifre To Broj.Milijarde
             ReDim mudtBrojdef.arudtSveDesetice(intJ).arstrDefinicije(9)
         Next intJ
 
-        For intJ = 1 To 7
+        For intJ = Broj.Cifre To Broj.Milijarde
 
             strKljuc = "d0" & VB6.Format(intJ)
             ' Keys d01 to d07 are read from the section "numbers" plus glaslanguage. Field K+1 of
@@ -2252,11 +2252,10 @@ SledecePravilo:
         End If
         bolCTRLChr = (dblTaster And &H40000000) > 0
         bolCont = (dblTaster And &H40000000) > 0
-        ' The low bit of GetKeyState is the toggle state of Caps Lock (20), Num Lock (144) and
-        ' Scroll Lock (&H91).
-        bolCapsLock = (GetKeyState(20) And 1) <> 0
-        bolNumLock = (GetKeyState(144) And 1) <> 0
-        bolScrollLock = (GetKeyState(&H91) And 1) <> 0
+        ' The low bit of GetKeyState is the toggle state of Caps Lock, Num Lock and Scroll Lock.
+        bolCapsLock = (GetKeyState(Keys.CapsLock) And 1) <> 0
+        bolNumLock = (GetKeyState(Keys.NumLock) And 1) <> 0
+        bolScrollLock = (GetKeyState(Keys.Scroll) And 1) <> 0
 
         ' The low byte of dblTaster is the key code that indexes the layout strings.
         intKeyCode = CShort(dblTaster And 255)
