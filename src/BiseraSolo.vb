@@ -1506,10 +1506,8 @@ DodajSlovo:
         Dim saSegmenti() As String
         Dim intDuzinaNiza As Short
         Dim strSePodeli As String
-        Dim strTemp As String
         Dim strProba As String
         strSePodeli = Chr(167)
-        strTemp = Chr(166)
         strTastatura = mstrKeyboardsPut
         saTastatura = Split(ProcitajBinarno(strTastatura, True), vbCrLf)
         intDuzinaNiza = UBound(saTastatura)
@@ -1533,59 +1531,57 @@ DodajSlovo:
     ''' nothing.
     ''' </summary>
     Private Sub J03ProcitajFiltere()
-        Dim arintIDFitera() As String
+        Dim arstrIDFiltera() As String
         Dim strSve As String
         Dim intDuzinaNiza As Short
         Dim saSegmenti() As String
         Dim saVektori() As String
         Dim intSegmenti As Short
-        Dim strTemp As String
+        Dim strIsprekidanaCrta As String
         Dim strSePodeli As String
         Dim strTemp1 As String
         Dim strTempKodni As String
         Dim saKodni() As String
-        Dim intPrjIzlaz As Short
+        Dim intRedniBrojUlaza As Short
         Dim i As Short
         Dim j As Short
         Dim varIDFiltera As Integer
-        Dim strSVerzijaJezika As String
-        Dim intPrjVerzija As Short
-        Dim strNatPrjVerzija As String
+        Dim strFilteri As String
+        Dim intBrojFiltera As Short
         strSePodeli = Chr(167)
-        strTemp = Chr(166)
-        strSVerzijaJezika = IniProcitajString(mstrGovornikSettings, "basics", "filter")
+        strIsprekidanaCrta = Chr(166)
+        strFilteri = IniProcitajString(mstrGovornikSettings, "basics", "filter")
 
-        arintIDFitera = Split(strSVerzijaJezika, "|")
-        intPrjVerzija = UBound(arintIDFitera) + 1
-        strNatPrjVerzija = mstrFiltersPut
-        strSve = ProcitajBinarno(strNatPrjVerzija, True)
+        arstrIDFiltera = Split(strFilteri, "|")
+        intBrojFiltera = UBound(arstrIDFiltera) + 1
+        strSve = ProcitajBinarno(mstrFiltersPut, True)
         saSegmenti = Split(strSve, vbCrLf)
         intSegmenti = UBound(saSegmenti)
-        If intPrjVerzija > 0 Then
-            ReDim marudtPredfilter(intPrjVerzija)
-            For j = 1 To intPrjVerzija
+        If intBrojFiltera > 0 Then
+            ReDim marudtPredfilter(intBrojFiltera)
+            For j = 1 To intBrojFiltera
                 ' Slots 1 to 128 hold input codes, so a filter with more than 128 codes is out of
                 ' range.
                 ReDim marudtPredfilter(j).arintUlaz(128)
             Next
         End If
-        For i = 1 To intPrjVerzija
+        For i = 1 To intBrojFiltera
             For j = 1 To intSegmenti
                 strTemp1 = saSegmenti(j)
                 saKodni = Split(strTemp1, strSePodeli)
                 varIDFiltera = Val(saKodni(0))
-                If varIDFiltera = Val(arintIDFitera(i - 1)) Then
+                If varIDFiltera = Val(arstrIDFiltera(i - 1)) Then
                     With marudtPredfilter(i)
                         .lngID = varIDFiltera  'idfiltera
                         .strIme = saKodni(1)  ' naziv filtera
                         strTempKodni = saKodni(2) 'vektori filtera
                         ' Prefixing a separator makes Split put the first code at index 1,
                         ' matching the 1-based slots.
-                        strTempKodni = strTemp & strTempKodni
-                        saVektori = Split(strTempKodni, strTemp)
+                        strTempKodni = strIsprekidanaCrta & strTempKodni
+                        saVektori = Split(strTempKodni, strIsprekidanaCrta)
                         intDuzinaNiza = UBound(saVektori)
-                        For intPrjIzlaz = 1 To intDuzinaNiza
-                            .arintUlaz(intPrjIzlaz) = saVektori(intPrjIzlaz)
+                        For intRedniBrojUlaza = 1 To intDuzinaNiza
+                            .arintUlaz(intRedniBrojUlaza) = saVektori(intRedniBrojUlaza)
                         Next
                         strTempKodni = saKodni(3)
                         .strIzlaz = strTempKodni
@@ -1593,19 +1589,17 @@ DodajSlovo:
                 End If
             Next
         Next
-        mint1BrojPredfiltera = intPrjVerzija
+        mint1BrojPredfiltera = intBrojFiltera
     End Sub
 
     Private Sub J04ProcitajGrupe()
-        Dim strTemp As String
+        Dim strIsprekidanaCrta As String
         Dim strTemp1 As String
         Dim arstrSaznaci() As String
         Dim intNumberOfLines As Short
         Dim i As Short
-        Dim strSePodeli As String
         Dim saSegmenti() As String
-        strSePodeli = Chr(167)
-        strTemp = Chr(166)
+        strIsprekidanaCrta = Chr(166)
         strTemp1 = mstrGroupsPut
         arstrSaznaci = Split(ProcitajBinarno(strTemp1, True), vbCrLf)
         intNumberOfLines = UBound(arstrSaznaci)
@@ -1613,7 +1607,7 @@ DodajSlovo:
         ReDim marudtGrupa(mintBrojGrupa)
         For i = 1 To mintBrojGrupa
             strTemp1 = arstrSaznaci(i)
-            saSegmenti = Split(strTemp1, strTemp)
+            saSegmenti = Split(strTemp1, strIsprekidanaCrta)
             marudtGrupa(i).intBrojSlova = Val(saSegmenti(0))
             marudtGrupa(i).strIme = saSegmenti(1)
             marudtGrupa(i).strNiz = saSegmenti(2)

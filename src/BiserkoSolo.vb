@@ -1933,12 +1933,11 @@ SledecePravilo:
         Dim intUB As Short
         Dim intI As Short
 
-        Dim strShift, strNoShift As String
+        Dim strSePodeli As String
 
         strTekst = mstrKeyboardsPut
 
-        strShift = Chr(&HA7)
-        strNoShift = Chr(&HA6) ' = ¦
+        strSePodeli = Chr(&HA7)
         ' Читање и обрада
         strTekst = ProcitajBinarno(strTekst, True)
         arstrTekst = Split(strTekst, vbCrLf)
@@ -1948,7 +1947,7 @@ SledecePravilo:
         If mint1BrojTastatura > 0 Then ReDim marudtTastature1(mint1BrojTastatura)
         For intI = 1 To mint1BrojTastatura
             strLinija = arstrTekst(intI)
-            arstrTastatura = Split(strLinija, strShift)
+            arstrTastatura = Split(strLinija, strSePodeli)
 
             With marudtTastature1(intI)
 
@@ -1981,10 +1980,10 @@ SledecePravilo:
         Dim intNumberOfFilterItems As Integer
         Dim intNumberOfFiltersData As Short
 
-        Dim strShift As String
-        Dim strNoShift As String
-        strShift = Chr(&HA7)
-        strNoShift = Chr(&HA6)
+        Dim strSePodeli As String
+        Dim strIsprekidanaCrta As String
+        strSePodeli = Chr(&HA7)
+        strIsprekidanaCrta = Chr(&HA6)
 
         strI = mstrGovornikSettings
         ' The speaker's "filter" option lists filter IDs split at "|", and their order sets the
@@ -2008,7 +2007,7 @@ SledecePravilo:
 
             For intJ = 1 To intNumberOfFiltersData
                 strOneFilterData = arstrText(intJ)
-                arstrOneLine = Split(strOneFilterData, strShift)
+                arstrOneLine = Split(strOneFilterData, strSePodeli)
                 intFilterID = Val(arstrOneLine(0))
 
                 ' An ID with no line in filters.dat leaves its codes all zero, so that filter
@@ -2019,10 +2018,10 @@ SledecePravilo:
                         .lngID = intFilterID
                         .strIme = arstrOneLine(1)
                         strI = arstrOneLine(2)
-                        ' The leading strNoShift makes the input codes 1-based, matching
-                        ' arintUlaz.
-                        strI = strNoShift & strI
-                        arstrFiltreBrojs = Split(strI, strNoShift)
+                        ' The leading strIsprekidanaCrta makes the input codes 1-based,
+                        ' matching arintUlaz.
+                        strI = strIsprekidanaCrta & strI
+                        arstrFiltreBrojs = Split(strI, strIsprekidanaCrta)
 
                         intNumberOfFilterItems = UBound(arstrFiltreBrojs)
                         For intK = 1 To intNumberOfFilterItems
@@ -2043,10 +2042,9 @@ SledecePravilo:
         Dim intI, intUB As Short
         Dim arstrTekst() As String
         Dim arstrLin() As String
-        Dim strShift, strNoShift As String
+        Dim strIsprekidanaCrta As String
 
-        strShift = Chr(&HA7)
-        strNoShift = Chr(&HA6)
+        strIsprekidanaCrta = Chr(&HA6)
         strTekst = mstrGroupsPut
         arstrTekst = Split(ProcitajBinarno(strTekst, True), vbCrLf)
         intUB = UBound(arstrTekst)
@@ -2054,7 +2052,7 @@ SledecePravilo:
         ReDim marudtGrupa(mintBrojGrupa)
         For intI = 1 To mintBrojGrupa
             strTekst = arstrTekst(intI)
-            arstrLin = Split(strTekst, strNoShift)
+            arstrLin = Split(strTekst, strIsprekidanaCrta)
 
             With marudtGrupa(intI)
                 .intBrojSlova = Val(arstrLin(0))
