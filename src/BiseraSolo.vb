@@ -2,12 +2,9 @@ Imports System.Management
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 ''' <summary>
-''' The three GUIDs must stay equal to ClassId, InterfaceId and EventsId, and changing any of them
-''' breaks clients built against the old ones.
+''' Changing ClassId, InterfaceId or EventsId breaks clients built against the old ones.
 ''' </summary>
-<Microsoft.VisualBasic.ComClass("5034035d-4e38-46c7-84f7-35d6cd62facd", "11b929d1-34ae-4c74-9725-31239ab5067a", "32c02895-06f7-488e-a637-bc3ff952714a")> Public Class BiseraSolo
-    
-    
+<ComClass(BiseraSolo.ClassId, BiseraSolo.InterfaceId, BiseraSolo.EventsId)> Public Class BiseraSolo
     ' This GUID guarantees that resulting components are unique:
     Public Const ClassId As String = "5034035d-4e38-46c7-84f7-35d6cd62facd"
     Public Const InterfaceId As String = "11b929d1-34ae-4c74-9725-31239ab5067a"
@@ -1429,20 +1426,20 @@ DodajSlovo:
     ''' the caret to that page's start, scrolls there and returns 0.
     ''' </summary>
     Public Function FisPage(ByRef hwnd As Integer, ByRef lngTemp As Integer) As Integer
-        Dim intTest As Integer
-        Dim intProba0 As Integer, lngEndLine As Integer, lngEndChar As Integer
+        Dim intLineLength As Integer
+        Dim lngLinija As Integer, lngEndLine As Integer, lngEndChar As Integer
         Dim intZadnja As Short, intPrva As Short
         Dim lngStart As Integer
         Dim lngEndText As Integer
         Dim lngStartLine As Integer
         SendMessage1(hwnd, EM_GETSEL, lngStart, lngEndChar)
-        intProba0 = SendMessage0(hwnd, EM_LINEFROMCHAR, lngStart, 0) + 1
+        lngLinija = SendMessage0(hwnd, EM_LINEFROMCHAR, lngStart, 0) + 1
         lngEndLine = SendMessage0(hwnd, EM_GETLINECOUNT, 0, 0)
         ' The last line's first character index plus its length gives the end of the text, e.g. a
         ' last line starting at 4000 with 500 characters gives 4500, which is page 3.
         lngStartLine = SendMessage0(hwnd, EM_LINEINDEX, lngEndLine - 1, 0)
-        intTest = SendMessage0(hwnd, EM_LINELENGTH, lngStartLine, 0)
-        lngEndText = lngStartLine + intTest
+        intLineLength = SendMessage0(hwnd, EM_LINELENGTH, lngStartLine, 0)
+        lngEndText = lngStartLine + intLineLength
         ' Assigning the quotient to a Short rounds it, and adding 1 when the result is below the
         ' quotient yields the ceiling either way. A selection start of 1999 gives page 1; 2000
         ' gives page 2.

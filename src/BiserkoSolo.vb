@@ -625,7 +625,6 @@ Imports Microsoft.VisualBasic.Compatibility
         Dim intI As Short
         Dim intJ As Short
         Dim intK As Short
-        Dim lngDuzina As Integer
 
         strNovaRec = ""
 
@@ -686,8 +685,7 @@ Imports Microsoft.VisualBasic.Compatibility
                 For intJ = 1 To intBrojSlova
                     strI = strI & Mid(strRec, intJ, 1) & " "
                 Next intJ
-                lngDuzina = 1
-                strRec = stringChopRight(strI, lngDuzina)
+                strRec = stringChopRight(strI, 1)
                 ' Bit 8 marks a spelled-out word, 16 the first word and 32 the last word. The low
                 ' bits come from Recnik.
                 arintRec(intI) = arintRec(intI) + TipReci.bezVokala
@@ -725,8 +723,7 @@ Imports Microsoft.VisualBasic.Compatibility
                 ElseIf (arintRec(intI) And TipReci.prva) = TipReci.prva Then
                     strNovaRec = strNovaRec & strRec & " "
                 Else
-                    lngDuzina = 1
-                    strNovaRec = stringChopRight(strNovaRec, lngDuzina) & strRec & " "
+                    strNovaRec = stringChopRight(strNovaRec, 1) & strRec & " "
                 End If
             Else
                 strNovaRec = strNovaRec & strRec & " "
