@@ -524,9 +524,9 @@ Module basStrings
 
         blnLeviPocetak = intStartNacin < 0
         blnLeviKraj = intLeviNacin < 0
-        blnLeviInvert = CBool(Math.Abs(intLeviNacin) = 2)
+        blnLeviInvert = Math.Abs(intLeviNacin) = 2
         blnDesniPocetak = intDesniNacin < 0
-        blnDesniInvert = CBool(Math.Abs(intDesniNacin) = 2)
+        blnDesniInvert = Math.Abs(intDesniNacin) = 2
 
         strOut = ""
         strTmp = strText
